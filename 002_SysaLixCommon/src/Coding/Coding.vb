@@ -10,6 +10,7 @@ Namespace Coding
     End Enum
 
     Public Enum CodePage
+        [DEFAULT] = 0
         WESTERN_EUROPEAN_WINDOWS = 1252
         CENTRAL_EUROPEAN_WINDOWS = 1250
         CENTRAL_EUROPEAN_DOS = 852

@@ -32,7 +32,7 @@ Public Class Wrapper
 
         ' An empty or missing config path falls back to the running application's own .config
         ' file. The fallback is stored back into appConfigFile, so later calls reuse it.
-        If appConfigFile = "" OrElse Not IO.File.Exists(appConfigFile) = True Then
+        If appConfigFile = "" OrElse Not System.IO.File.Exists(appConfigFile) = True Then
             appConfigFile = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile
         End If
 
@@ -57,7 +57,7 @@ Public Class Wrapper
 
         Dim value As String
         ' A missing project file returns Nothing, the same result as a missing key.
-        If IO.File.Exists(ProjectFile) = False Then
+        If System.IO.File.Exists(ProjectFile) = False Then
             value = Nothing
         Else
             Try

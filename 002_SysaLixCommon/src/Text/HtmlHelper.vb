@@ -196,17 +196,17 @@ Namespace Text
 
                 groups2 = htmlFinder.GetGroupsByNumber(matches, 6)
 
-                groups = AddArray(groups, groups2)
+                groups = Helper.Strings.AddArray(groups, groups2)
                 groups2 = htmlFinder.GetGroupsByNumber(matches, 5)
 
-                groups = AddArray(groups, groups2)
+                groups = Helper.Strings.AddArray(groups, groups2)
                 groups3 = htmlFinder.GetGroupsByNumber(matches, 3)
 
-                groups = AddArray(groups, groups3)
+                groups = Helper.Strings.AddArray(groups, groups3)
 
 
                 groups4 = htmlFinder.GetGroupsByNumber(matches, 1)
-                groups = AddArray(groups, groups4)
+                groups = Helper.Strings.AddArray(groups, groups4)
 
                 ' A second search on the same text picks image paths written as text inside a
                 ' span. They end in files/image, then 1 to 5 word characters and a 3- or
@@ -217,7 +217,7 @@ Namespace Text
                     htmlFinder.GetMatchObject("<span>(.*?files/image\w{1,5}\.\w{3,4}).*</span>", _
                                                False, SysaLix.Common.RegexExp.FindReplace.regexExpOptions.WC)
                 groups2 = htmlFinder.GetGroupsByNumber(matches, 1)
-                groups = AddArray(groups, groups2)
+                groups = Helper.Strings.AddArray(groups, groups2)
 
                 ' Filtered values are set to "" rather than removed, so the returned array keeps
                 ' one slot per capture and callers must skip empty strings.
