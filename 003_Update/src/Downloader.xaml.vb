@@ -92,7 +92,7 @@ Partial Public Class Downloader
             Try
                 ' Split and get the data from the command line
                 commandLineArray = {}
-                Split(Environment.CommandLine, " /", commandLineArray, -1, "")
+                Helper.Strings.Split(Environment.CommandLine, " /", commandLineArray, -1, "")
                 For count = 0 To commandLineArray.Length - 1
                     commandLineArray(count) = "/" & commandLineArray(count)
                 Next
@@ -145,18 +145,18 @@ Partial Public Class Downloader
         Try
             If _downloader.ErrorString <> "" OrElse _downloader.Size = 0 Then
                 MsgBox("Failed to load, try another time! Error message:" & Environment.NewLine & _downloader.ErrorString)
-                If IO.File.Exists(AppDomain.CurrentDomain.BaseDirectory & _product & ".exe") Then
+                If System.IO.File.Exists(AppDomain.CurrentDomain.BaseDirectory & _product & ".exe") Then
                     System.Diagnostics.Process.Start(AppDomain.CurrentDomain.BaseDirectory & _product & ".exe")
                 End If
                 End
             End If
 
             ' Check if returned file is the correct filesize, if not show a message and return
-            Dim myFile As New IO.FileInfo(_downloader.LocalDirectory & "\" & _downloader.Files(0).Name)
+            Dim myFile As New System.IO.FileInfo(_downloader.LocalDirectory & "\" & _downloader.Files(0).Name)
 
             If (myFile.Length <> _downloader.Size) Then
                 MsgBox("Failed to load, try another time!")
-                If IO.File.Exists(AppDomain.CurrentDomain.BaseDirectory & _product & ".exe") Then
+                If System.IO.File.Exists(AppDomain.CurrentDomain.BaseDirectory & _product & ".exe") Then
                     System.Diagnostics.Process.Start(AppDomain.CurrentDomain.BaseDirectory & _product & ".exe")
                 End If
                 End

@@ -52,7 +52,7 @@ Public Class ReqLicense
     End Function
 
     Public Function ImportLicense(licenseFile As String, Optional ByRef licInfo As String = "") As Boolean
-        Me.Import(licenseFile)
+        Me.isValidImport = Me.Import(licenseFile)
         licInfo = Generator.Licensee
         Return (Me.isValidImport)
     End Function
@@ -113,7 +113,7 @@ Public Class ReqLicense
                 ExecuteFile(Path.GetDirectoryName(generatorFilePath), WindowStyle.Normal)
                 Return True
             Catch ex As Exception
-                ShowError("Error generating license request." & vbCrLf & ex.Message, MessageType.Error, True, True, True)
+                ShowError("Error generating license request." & vbCrLf & ex.Message, MessageType.Errors, True, True, True)
                 Return False
             End Try
         End If
