@@ -151,7 +151,7 @@ Public Class Watcher
             Return False
         Finally
             'закрываем файл
-            s.Close()
+            If s IsNot Nothing Then s.Close()
             'проверяем (чтобы точно закрыть)
             If File.Exists(sourceFileName) AndAlso GetFileSize(sourceFileName) = 0 Then
                 'если все нормально и файл пустой то можно спокойно удалять
@@ -167,13 +167,11 @@ Public Class Watcher
     ''' <returns>bool</returns>
     ''' <remarks></remarks>
     Public Shared Function MoveSafeFileRepeat(ByVal fileName As String, ByVal destinationFileName As String) As Boolean
-        ' Returns True whenever the first attempt does not throw, whatever MoveSafeFile returned.
-        ' After the retry path it falls through and returns False.
+        ' Returns what MoveSafeFile returned; the second attempt runs only when the first throws.
         Dim MyWatch As New Watcher()
         Try
             Try
-                MyWatch.MoveSafeFile(fileName, destinationFileName)
-                Return True
+                Return MyWatch.MoveSafeFile(fileName, destinationFileName)
             Catch ex As Exception
                 'Спим случайно(но не более секунды) и пробуем еще
                 System.Threading.Thread.Sleep(Int(501 * Rnd() + 0))
@@ -181,7 +179,7 @@ Public Class Watcher
                 If (Not File.Exists(fileName)) Then Exit Try
                 ' An exception from this second attempt is wrapped by the outer Catch, with both
                 ' paths in the message.
-                MyWatch.MoveSafeFile(fileName, destinationFileName)
+                Return MyWatch.MoveSafeFile(fileName, destinationFileName)
             End Try
 
         Catch ex As Exception

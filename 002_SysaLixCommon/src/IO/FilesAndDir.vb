@@ -326,10 +326,9 @@ Namespace IO
                 ' Only files directly in folderPath are examined.
                 Dim listOfFiles() As String = System.IO.Directory.GetFiles(folderPath)
                 For zz As Integer = 0 To listOfFiles.GetUpperBound(0)
-                    ' The test runs on the full path from GetFiles, folder part included, and an
-                    ' empty killMask selects every file. The found index is turned into text and
-                    ' back before the comparison with -1.
-                    If System.IO.Path.GetFileNameWithoutExtension(listOfFiles(zz).IndexOf(killMask)) <> -1 Then
+                    ' The test runs on the file name without its extension, and an empty killMask
+                    ' selects every file.
+                    If System.IO.Path.GetFileNameWithoutExtension(listOfFiles(zz)).IndexOf(killMask) <> -1 Then
                         ' Failures on single files are not reported; FileDelete's result is
                         ' dropped.
                         FileDelete(listOfFiles(zz))
@@ -891,8 +890,7 @@ Namespace IO
 
             Dim fs As StreamWriter = Nothing
             Try
-                ' The file is always opened for overwrite.
-                fs = New StreamWriter(fileName, False, encoding)
+                fs = New StreamWriter(fileName, isAppend, encoding)
                 fs.Write(contents)
                 Return True
             Catch ex As Exception
@@ -1068,6 +1066,7 @@ Namespace IO
                         MoveFile(fileList(i), destinationFolder & "\" & Path.GetFileName(fileList(i)))
                     End If
                 Next i
+                Return True
             Catch ex As Exception
                 Throw New Exception(Logger.FixIt.ErrorDetails(ex))
             End Try
@@ -1352,7 +1351,7 @@ Namespace IO
                 subDirs = Directory.GetDirectories(pathName)
                 Dim i As Int32
                 For i = 0 To CInt(subDirs.Length - 1)
-                    GetFilesListRecursion(subDirs(i), arrList, IsRecursion.TrueRecursion, filter, errorString)
+                    GetFilesListByFilter(subDirs(i), arrList, IsRecursion.TrueRecursion, filter, errorString, mask, isFullPathOrName)
                 Next
                 Return True
             Catch ex As Exception
@@ -1429,8 +1428,8 @@ Namespace IO
                     currentByte += bytesRead
                     If bytesRead = 0 Then Exit Do
                     ' Write to the new data to the file.
-                    fs.Seek(currentByte - myBuffer.Length, SeekOrigin.Begin)
-                    fs.Write(myBuffer)
+                    fs.Seek(currentByte - bytesRead, SeekOrigin.Begin)
+                    fs.Write(myBuffer, 0, bytesRead)
 
                 Loop
                 fs.Close()
@@ -1542,7 +1541,7 @@ Namespace IO
                 'Also, MULTIPLES MUST have been dealt with in a previous step.
 
                 If fileName <> "" Then
-                    tmpstr = Path.GetDirectoryName(fileName)
+                    tmpstr = Path.GetDirectoryName(fileName).Replace("/", "\")
                     'Strip out the root portion
                     tmpstr = Mid(tmpstr, CType(Len(rootPath) + 1, Integer))
                 End If

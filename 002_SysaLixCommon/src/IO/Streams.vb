@@ -109,9 +109,7 @@ Namespace IO
       Try
         Dim sb As New System.Text.StringBuilder
         sb = FileToStrBuilder(fileName, encoding, codePage)
-        ' The result is written with Encode.DEFAULT and no code page, not with the encoding the
-        ' file was read in.
-        StringBuilderToFile(sb.Replace(search, replace), fileName, SysaLix.Common.Coding.Encode.DEFAULT, Nothing)
+        StringBuilderToFile(sb.Replace(search, replace), fileName, encoding, codePage)
 
         sb = Nothing
 
