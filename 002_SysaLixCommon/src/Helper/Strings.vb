@@ -51,9 +51,8 @@ Namespace Helper
                                                             ByVal replacement As String, _
                                                             Optional ByVal splitter As String = ",", _
                                                             Optional ByVal equal As String = "=") As String
-            ' A replacement with no splitter returns line untouched, even a valid single pair such
-            ' as "a=b".
-            If replacement = "" OrElse replacement.IndexOf(splitter) = -1 Then Return line
+            ' A replacement with no equal sign returns line untouched.
+            If replacement = "" OrElse replacement.IndexOf(equal) = -1 Then Return line
             Try
                 Dim arrReplacements(,) As String = GetArrayReplacements(replacement, splitter, equal)
                 ' Pairs apply in list order, and later pairs see earlier output. For example,
@@ -138,8 +137,8 @@ Namespace Helper
             End Try
         End Function
         ''' <summary>
-        ''' No return value is ever assigned, so the result is always False. A failure shows only by
-        ''' appConfigFile being overwritten with the error details.
+        ''' Returns FillCombo's result. A failure shows only by appConfigFile being overwritten with
+        ''' the error details.
         ''' </summary>
         Public Shared Function FillComboByKey(ByRef combo As ComboBox, ByRef appConfigFile As String, ByVal key As String, _
                                 Optional separator As String = "|") As Boolean
@@ -147,7 +146,7 @@ Namespace Helper
             Dim list As String
             Try
                 list = [set].GetValue(key)
-                FillCombo(combo, list, separator)
+                Return FillCombo(combo, list, separator)
             Catch x As Exception
                 ' Лень в логи настраивать надеюсь программист сам разберется
                 appConfigFile = FixIt.ErrorDetails(x)
@@ -470,10 +469,11 @@ Namespace Helper
             ' character count. For example, "abc" is 3 bytes with upper bound 2, so it is returned
             ' as is.
             If buffer.Length >= arrBuffer.GetUpperBound(0) Then Return buffer
+            Dim last As Short = arrBuffer.GetUpperBound(0)
+            ' Two zero bytes after the text let every lookahead (i + 1 or i + 2) read past its end.
+            ReDim Preserve arrBuffer(last + 2)
             Try
-                For i As Short = 0 To arrBuffer.GetUpperBound(0)
-                    ' Every lookahead reads i + 1 or i + 2. A lead byte at the end of the array
-                    ' throws, and the Catch turns that into "" with errorString set.
+                For i As Short = 0 To last
                     Select Case arrBuffer(i)
                         Case 194 '0xC2
                             If arrBuffer(i + 1) = 152 Then tmp = "Ш" : i += 1
@@ -511,9 +511,9 @@ Namespace Helper
                             If arrBuffer(i + 1) = 183 Then tmp = "ч" : i += 1
                             If arrBuffer(i + 1) = 184 Then tmp = "ш" : i += 1
                             If arrBuffer(i + 1) = 185 Then tmp = "щ" : i += 1
-                            If arrBuffer(i + 1) = 188 Then tmp = "ъ" : i += 1
+                            If arrBuffer(i + 1) = 186 Then tmp = "ъ" : i += 1
                             If arrBuffer(i + 1) = 187 Then tmp = "ы" : i += 1
-                            If arrBuffer(i + 1) = 186 Then tmp = "ь" : i += 1
+                            If arrBuffer(i + 1) = 188 Then tmp = "ь" : i += 1
                             If arrBuffer(i + 1) = 189 Then tmp = "э" : i += 1
                             If arrBuffer(i + 1) = 190 Then tmp = "ю" : i += 1
                             If arrBuffer(i + 1) = 191 Then tmp = "я" : i += 1
@@ -521,8 +521,8 @@ Namespace Helper
                         Case 209 ' 0xD1
                             If arrBuffer(i + 1) = 147 Then tmp = "Г" : i += 1
                             If arrBuffer(i + 1) = 146 Then tmp = "Р" : i += 1
-                            If arrBuffer(i + 1) = 154 Then tmp = "Ъ" : i += 1
-                            If arrBuffer(i + 1) = 153 Then tmp = "Ь" : i += 1
+                            If arrBuffer(i + 1) = 153 Then tmp = "Ъ" : i += 1
+                            If arrBuffer(i + 1) = 154 Then tmp = "Ь" : i += 1
                             If arrBuffer(i + 1) = 156 Then tmp = "Э" : i += 1
                             If arrBuffer(i + 1) = 155 Then tmp = "Ю" : i += 1
                             If arrBuffer(i + 1) = 159 Then tmp = "Я" : i += 1
@@ -673,11 +673,9 @@ Namespace Helper
                     c = Asc(input.Substring(i))
                     If c >= 192 Then
                         If c >= 240 Then
-                            ' Replace changes every occurrence of that character in the string,
-                            ' not only the one at i.
-                            input = input.Replace(input.Substring(i, 1), Chr(c - 16)) 'eng
+                            Mid(input, i + 1, 1) = Chr(c - 16) 'eng
                         Else
-                            input = input.Replace(input.Substring(i, 1), Chr(c - 64)) ' pyc
+                            Mid(input, i + 1, 1) = Chr(c - 64) ' pyc
                         End If
                     End If
                 Next
@@ -1037,67 +1035,67 @@ Namespace Helper
                 rusString = Replace(rusString, "Ã", "G")
                 rusString = Replace(rusString, "Ä", "D")
                 rusString = Replace(rusString, "Å", "E")
-                rusString = Replace(rusString, "Æ", "E")
-                rusString = Replace(rusString, "Ç", "J")
-                rusString = Replace(rusString, "É", "Z")
-                rusString = Replace(rusString, "Ê", "I")
-                rusString = Replace(rusString, "Ë", "I")
-                rusString = Replace(rusString, "Ì", "K")
-                rusString = Replace(rusString, "Í", "L")
-                rusString = Replace(rusString, "Î", "M")
-                rusString = Replace(rusString, "Ï", "N")
-                rusString = Replace(rusString, "Ð", "O")
-                rusString = Replace(rusString, "Ñ", "P")
-                rusString = Replace(rusString, "Ò", "R")
-                rusString = Replace(rusString, "Ò", "S")
-                rusString = Replace(rusString, "Ó", "T")
-                rusString = Replace(rusString, "Ô", "U")
-                rusString = Replace(rusString, "Õ", "F")
-                rusString = Replace(rusString, "Ö", "H")
-                rusString = Replace(rusString, "×", "TC")
-                rusString = Replace(rusString, "Ø", "CH")
+                rusString = Replace(rusString, "¨", "E")
+                rusString = Replace(rusString, "Æ", "J")
+                rusString = Replace(rusString, "Ç", "Z")
+                rusString = Replace(rusString, "È", "I")
+                rusString = Replace(rusString, "É", "I")
+                rusString = Replace(rusString, "Ê", "K")
+                rusString = Replace(rusString, "Ë", "L")
+                rusString = Replace(rusString, "Ì", "M")
+                rusString = Replace(rusString, "Í", "N")
+                rusString = Replace(rusString, "Î", "O")
+                rusString = Replace(rusString, "Ï", "P")
+                rusString = Replace(rusString, "Ð", "R")
+                rusString = Replace(rusString, "Ñ", "S")
+                rusString = Replace(rusString, "Ò", "T")
+                rusString = Replace(rusString, "Ó", "U")
+                rusString = Replace(rusString, "Ô", "F")
+                rusString = Replace(rusString, "Õ", "H")
+                rusString = Replace(rusString, "Ö", "TC")
+                rusString = Replace(rusString, "×", "CH")
+                rusString = Replace(rusString, "Ø", "SH")
                 rusString = Replace(rusString, "Ù", "SH")
-                rusString = Replace(rusString, "Ú", "SH")
-                rusString = Replace(rusString, "Û", "")
-                rusString = Replace(rusString, "Ü", "Y")
-                rusString = Replace(rusString, "Ý", "")
-                rusString = Replace(rusString, "Þ", "E")
-                rusString = Replace(rusString, "ß", "U")
-                rusString = Replace(rusString, "à", "AI")
+                rusString = Replace(rusString, "Ú", "")
+                rusString = Replace(rusString, "Û", "Y")
+                rusString = Replace(rusString, "Ü", "")
+                rusString = Replace(rusString, "Ý", "E")
+                rusString = Replace(rusString, "Þ", "U")
+                rusString = Replace(rusString, "ß", "AI")
 
-                rusString = Replace(rusString, "á", "a")
-                rusString = Replace(rusString, "â", "b")
-                rusString = Replace(rusString, "ã", "v")
-                rusString = Replace(rusString, "ä", "g")
-                rusString = Replace(rusString, "å", "d")
-                rusString = Replace(rusString, "æ", "e")
-                rusString = Replace(rusString, "ç", "e")
-                rusString = Replace(rusString, "è", "j")
-                rusString = Replace(rusString, "é", "z")
-                rusString = Replace(rusString, "ê", "i")
-                rusString = Replace(rusString, "ë", "i")
-                rusString = Replace(rusString, "ì", "k")
-                rusString = Replace(rusString, "í", "l")
-                rusString = Replace(rusString, "î", "m")
-                rusString = Replace(rusString, "ï", "n")
-                rusString = Replace(rusString, "ð", "o")
-                rusString = Replace(rusString, "ñ", "p")
-                rusString = Replace(rusString, "ò", "r")
-                rusString = Replace(rusString, "ó", "s")
-                rusString = Replace(rusString, "ô", "t")
-                rusString = Replace(rusString, "õ", "y")
-                rusString = Replace(rusString, "ö", "f")
-                rusString = Replace(rusString, "÷", "h")
-                rusString = Replace(rusString, "ø", "tc")
-                rusString = Replace(rusString, "ù", "ch")
-                rusString = Replace(rusString, "ú", "sh")
-                rusString = Replace(rusString, "û", "sh")
+                rusString = Replace(rusString, "à", "a")
+                rusString = Replace(rusString, "á", "b")
+                rusString = Replace(rusString, "â", "v")
+                rusString = Replace(rusString, "ã", "g")
+                rusString = Replace(rusString, "ä", "d")
+                rusString = Replace(rusString, "å", "e")
+                rusString = Replace(rusString, "¸", "e")
+                rusString = Replace(rusString, "æ", "j")
+                rusString = Replace(rusString, "ç", "z")
+                rusString = Replace(rusString, "è", "i")
+                rusString = Replace(rusString, "é", "i")
+                rusString = Replace(rusString, "ê", "k")
+                rusString = Replace(rusString, "ë", "l")
+                rusString = Replace(rusString, "ì", "m")
+                rusString = Replace(rusString, "í", "n")
+                rusString = Replace(rusString, "î", "o")
+                rusString = Replace(rusString, "ï", "p")
+                rusString = Replace(rusString, "ð", "r")
+                rusString = Replace(rusString, "ñ", "s")
+                rusString = Replace(rusString, "ò", "t")
+                rusString = Replace(rusString, "ó", "y")
+                rusString = Replace(rusString, "ô", "f")
+                rusString = Replace(rusString, "õ", "h")
+                rusString = Replace(rusString, "ö", "tc")
+                rusString = Replace(rusString, "÷", "ch")
+                rusString = Replace(rusString, "ø", "sh")
+                rusString = Replace(rusString, "ù", "sh")
+                rusString = Replace(rusString, "ú", "")
+                rusString = Replace(rusString, "û", "y")
                 rusString = Replace(rusString, "ü", "")
-                rusString = Replace(rusString, "ý", "y")
-                rusString = Replace(rusString, "þ", "")
-                rusString = Replace(rusString, "ÿ", "e")
-                rusString = Replace(rusString, "ß", "u")
-                rusString = Replace(rusString, "à", "ai")
+                rusString = Replace(rusString, "ý", "e")
+                rusString = Replace(rusString, "þ", "u")
+                rusString = Replace(rusString, "ÿ", "ai")
 
                 rusString = Replace(rusString, ":", "")
                 rusString = Replace(rusString, "&", "and")

@@ -492,7 +492,7 @@ Namespace RegexExp
                     If stringArray(i) IsNot Nothing Then
                         Dim j As Short
                         For j = 0s To CType(f.GetUpperBound(0), Short)
-                            If sK.IndexOf(f(j)) <> 0 Then
+                            If f(j) = "" OrElse sK.IndexOf(f(j)) <> 0 Then
                                 frgx.TextToParse = sK
                                 ' GetOneMatch returns Nothing for an empty line or a failed
                                 ' pattern. In VB, Nothing = "" is True, so such lines count as no
