@@ -261,16 +261,16 @@ Namespace DevEnv
             ' Constructors, and matches whose name could not be read, get no test.
             If (procName <> "New") AndAlso (procName <> "") Then
               testMethod.methodName = procName
-              'строим тесты для  текущей процедуры
-              testMethod.methodTest = CreateProcedureTest(arrListOfProcedures(i))
 
               'drop comments before current methodTest
               If i = 0 Then
                 ' The first match begins at the first <summary> of the whole input, which can lie
-                ' before the procedure's own block. Only the text from the last "''' <summary>"
-                ' line onward is kept, plus the three lines above it.
-                testMethod.methodTest = GetLastSubstring(testMethod.methodTest, "''' <summary>", vbCrLf, 3)
+                ' before the procedure's own block. Only the text from its last <summary> line
+                ' onward is kept, so the test gets the procedure's own description.
+                arrListOfProcedures(i) = GetLastSubstring(arrListOfProcedures(i), "<summary>", vbCrLf)
               End If
+              'строим тесты для  текущей процедуры
+              testMethod.methodTest = CreateProcedureTest(arrListOfProcedures(i))
 
               ' The longer pattern must be replaced first. Otherwise the next Replace would turn
               ' it into "'         '" and leave two apostrophes on the line.

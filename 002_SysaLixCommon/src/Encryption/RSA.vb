@@ -62,6 +62,7 @@ Public Class RSA
                 Strings.ErrorDetails & vbNewLine & "publicKey = " & publicKey.ToString & vbNewLine & Logger.FixIt.ErrorDetails(ex))
         End Try
         rsaProvider.Clear()
+        rsaProvider = New RSACryptoServiceProvider
     End Function
 
     Function Decrypt(ByVal cipherText As String, ByVal pairXmlKey As String) As String
@@ -80,6 +81,7 @@ Public Class RSA
             Decrypt = ""
         Finally
             rsaProvider.Clear()
+            rsaProvider = New RSACryptoServiceProvider
         End Try
     End Function
 

@@ -20,6 +20,7 @@ Public Class Utils
     Public Function KillProcess() As Boolean
         If p IsNot Nothing Then
             p.Kill()
+            Return True
         End If
     End Function
 
@@ -121,6 +122,7 @@ Public Class Utils
             If isWait AndAlso (Not p Is Nothing) Then
                 p.WaitForExit()
             End If
+            StartAppAndWait = True
         Catch ex As Exception
             Throw New Exception(Stringss.ErrorIn & " Utils.StartAppAndWait (Ждем окончание процесса, который запустили)" & vbNewLine & _
              "данные в момент ошибки" & vbNewLine & "fileName(Запускаемый файл, окончание которого ждем) = " & _
@@ -143,7 +145,6 @@ Public Class Utils
         procStartInfo.Arguments = arguments
         procProcess = System.Diagnostics.Process.Start(procStartInfo)
         procProcess.WaitForExit(timeOut)
-        procProcess.Kill()
         If Not procProcess.HasExited Then
             If procProcess.Responding Then
                 procProcess.CloseMainWindow()
@@ -166,7 +167,7 @@ Public Class Utils
                 .StartInfo.UseShellExecute = True
                 .StartInfo.RedirectStandardOutput = False
                 .StartInfo.WindowStyle = windowStyle
-                .Start()
+                ExecuteFile = .Start()
             End With
 
         Catch e As System.Exception
@@ -262,6 +263,7 @@ Public Class Utils
                 If proc.HasExited = False Then
                     proc.Kill()
                 End If
+                KillAllProcess = True
             Next
         Catch ex As Exception
             Throw New Exception(Stringss.ErrorIn & "Utils.KillAllProcess (Убить процесс по имени программы и Заголовку главного окна)" & vbNewLine & _
