@@ -29,11 +29,10 @@ Public Class ErrorForm
             psConfigFile = ""
         End Try
 
-        psOldConfigFile = ""
+        psOldConfigFile = Wrapper.ProjectFile
         If System.IO.File.Exists(psConfigFile) Then
-            ' The shared config path is saved here and written back at the end of the constructor.
-            psOldConfigFile = Wrapper.appConfigFile
-            Wrapper.appConfigFile = psConfigFile
+            ' The shared config path, saved above, is written back at the end of the constructor.
+            Wrapper.ProjectFile = psConfigFile
             Try
                 Obfuscation = CBool(Wrapper.GetValueFromAppConfig("Obfuscation", "appSettings"))
             Catch ex As Exception
@@ -53,7 +52,7 @@ Public Class ErrorForm
                 Me.Errors = New ErrorsEn
                 HelpProvider.HelpNamespace = Application.StartupPath & "\1ch-en.chm"
         End Select
-        Wrapper.appConfigFile = psOldConfigFile
+        Wrapper.ProjectFile = psOldConfigFile
     End Sub
 
     Private Sub m_closeButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click

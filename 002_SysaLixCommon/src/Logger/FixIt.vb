@@ -434,9 +434,8 @@ Public Class FixIt
             End If
 
             ' The position is read from and written back to the config after every entry, so it
-            ' survives restarts; a missing position or size reads as 0. The entry is stamped
-            ' Errors whatever messageType is; messageType only decides whether it is written.
-            cyclicLogPosition = CStr(WriteToCyclicLog(cyclicLogName, message, SysaLix.Common.Constants.MessageType.Errors, CInt(cyclicLogPosition), CInt(CyclicLogFileSize)))
+            ' survives restarts; a missing position or size reads as 0.
+            cyclicLogPosition = CStr(WriteToCyclicLog(cyclicLogName, message, messageType, CInt(cyclicLogPosition), CInt(CyclicLogFileSize)))
             SaveValueToAppConfig("CyclicLogPosition", cyclicLogPosition, "String", "")
         Catch globError As Exception
             Throw New Exception("Ошибка в WriteToCyclicLog (Записываем сообщение в циклический журнал)" & vbCrLf & _
@@ -497,7 +496,6 @@ Public Class FixIt
         If ((CLng(GetValueFromAppConfig("EventMessageTypeLevel"))) And CLng(messageType)) = 0 Then Exit Sub
         Try
             Dim EventSource As String = GetValueFromAppConfig("EventSource")
-            ' EventSource names the event log here; the source is always the product name.
             If EventSource = "" Then EventSource = System.Windows.Forms.Application.ProductName
             Dim eventLog As System.Diagnostics.EventLogEntryType
             ' Errors and Failure both map to Error; any other type leaves the entry type at 0.
@@ -515,7 +513,7 @@ Public Class FixIt
             ' The event ID is the stored EventNumbers value plus one and is saved back, so IDs
             ' rise across runs; a missing value starts at 1.
             Dim eventNumber As Integer = CInt(GetValueFromAppConfig("EventNumbers")) + 1
-            objLog.WriteLogEntry(EventSource, System.Windows.Forms.Application.ProductName, message, eventLog, eventNumber, 0)
+            objLog.WriteLogEntry(System.Windows.Forms.Application.ProductName, EventSource, message, eventLog, eventNumber, 0)
             SaveValueToAppConfig("EventNumbers", CStr(eventNumber), "String", "")
         Catch globError As Exception
             Throw New Exception("Ошибка в WriteToEvent (Записываем сообщение в циклический журнал)" & vbCrLf & _
@@ -567,16 +565,12 @@ Public Class FixIt
         End Set
     End Property
 
-    ''' <summary>
-    ''' This property reads and writes m_splitter, used by getProcessName, not m_separator, which
-    ''' separates the fields of flow messages.
-    ''' </summary>
     Public Property FlowPocessSeparator() As String
         Get
-            Return m_splitter
+            Return m_separator
         End Get
         Set(ByVal Value As String)
-            m_splitter = Value
+            m_separator = Value
         End Set
     End Property
 
@@ -997,10 +991,7 @@ Public Class FixIt
                     Helper.Strings.Split(arrList(i2), separator, strArr2, -1, "")
                     Dim duration As String = strArr2(2)
                     Dim processName2 As String = strArr2(0)
-                    ' Unlike the split above, this splits on the first character of separator
-                    ' only, which matches the whole separator only when it is one character, such
-                    ' as the default "|".
-                    strArr1 = arrList(i1).Split(CChar(separator))
+                    Helper.Strings.Split(arrList(i1), separator, strArr1, -1, "")
                     arrList(i2) = ""
                     ' Only fields 0 to 4 are kept in the merged line.
                     arrList(i1) = strArr1(0) & separator & strArr1(1) & separator & strArr1(2) & "," & duration & separator & strArr1(3) & separator & strArr1(4)
@@ -1036,7 +1027,7 @@ Public Class FixIt
                 Helper.Strings.Split(arrList(i1), separator, arrColumn, -1, "")
                 Dim prevSumCMUM As String = arrColumn(3)
                 For i2 = i1 - 1 To 0 Step -1
-                    If arrList(i2).IndexOf(prevSumCMUM) <= 1 Then Continue For
+                    If arrList(i2) Is Nothing OrElse arrList(i2).IndexOf(prevSumCMUM) <= 1 Then Continue For
                     Dim roleOwner As String = arrColumn(0)
                     Dim duration As String = arrColumn(2)
                     Helper.Strings.Split(arrList(i2), separator, arrColumn, -1, "")
@@ -1044,7 +1035,7 @@ Public Class FixIt
                     arrList(i1) = ""
                     arrList(i2) = arrList(i2).Replace(separator & currSumCMUM & separator, separator & currSumCMUM & "," & duration & separator)
                     For i3 = i2 + 1 To i1 - 1
-                        arrList(i3) = arrList(i3).Replace(separator & roleOwner & separator, separator & arrColumn(0) & separator)
+                        If arrList(i3) IsNot Nothing Then arrList(i3) = arrList(i3).Replace(separator & roleOwner & separator, separator & arrColumn(0) & separator)
                     Next
                     Exit For
                 Next
@@ -1211,8 +1202,9 @@ Public Class FixIt
             ' glueOneColourProcess uses.
             Dim arr1() As String = CreateProcess(arr)
             glueOneColourProcess(arr1)
-            If isFindAllClosedProcess Then findAllClosedProcess(arr1, separator)
+            If isFindAllClosedProcess Then findAllClosedProcess(arr1, "</xls/>")
             If isDeleteNameTime Then DeleteNameAndTime(arr1)
+            FilesAndDir.ArrayToFile(fileName, arr1)
 
         Catch globError As Exception
             Throw New Exception("Ошибка в Sub CreateExcelBusinessProcess" & vbCrLf & _

@@ -104,6 +104,7 @@ Public Class Wrapper
             oAS.APPSETTINGS_ELEMENT = "configuration//" & section ' "appSettings"
             oAS.Add(key, value, type, description)
             oAS.Dispose()
+            Return True
         Catch ex As Exception
             Throw New Exception(SysaLix.Common.Logger.FixIt.ErrorDetails(ex))
         End Try
