@@ -8,18 +8,16 @@ Namespace XML
 ''' Лента RSS 2.0: элементы, добавленные через AddItem, дописываются в файл ленты методом AddToRssFile.
 ''' </summary>
 Public Class Rss
-    Private ReadOnly fileName As String
     Private ReadOnly title As String
     Private ReadOnly link As String
     Private ReadOnly description As String
     Private ReadOnly items As New List(Of RssItem)
 
-    ''' <param name="fileName">Файл ленты</param>
+    ''' <param name="fileName">Файл ленты; запись - в файл, названный в AddToRssFile</param>
     ''' <param name="title">Заголовок канала</param>
     ''' <param name="link">Ссылка канала</param>
     ''' <param name="description">Описание канала</param>
     Public Sub New(ByVal fileName As String, ByVal title As String, ByVal link As String, ByVal description As String)
-        Me.fileName = fileName
         Me.title = title
         Me.link = link
         Me.description = description
