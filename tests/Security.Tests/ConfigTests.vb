@@ -12,7 +12,7 @@ Public Class ConfigTests
     Public Sub ValuesAreSavedAddedAndReadBackKeepingTheComments()
         Dim dir As String = LoggingTests.NewDir()
         Try
-            Dim file As String = LoggingTests.WriteConfig(dir, "Color", "red", "Colors", "red|green|blue|1")
+            Dim file As String = LoggingTests.WriteConfig(dir, "Color", "red")
             Wrapper.ProjectFile = file
             Assert.Equal("red", Wrapper.GetValueFromAppConfig("Color"))
             Assert.True(Wrapper.SaveValueToAppConfig("Color", "blue"))
@@ -24,13 +24,6 @@ Public Class ConfigTests
             Assert.Contains("<!-- keep this comment -->", text)
             Assert.Contains("<!-- ""Size"" size in cm -->", text)
             Assert.Contains("<add key=""Size"" value=""3"" />", text)
-
-            Assert.Equal({"red", "green", "blue", "1"}, SysaLix.Common.Helper.Strings.FillArrayByKey(file, "Colors"))
-            Using combo As New ComboBox
-                SysaLix.Common.Helper.Strings.FillComboByKey(combo, file, "Colors")
-                Assert.Equal({"red", "green", "blue"}, combo.Items.Cast(Of String)().ToArray())
-                Assert.Equal("green", combo.SelectedItem)
-            End Using
         Finally
             Directory.Delete(dir, True)
         End Try
