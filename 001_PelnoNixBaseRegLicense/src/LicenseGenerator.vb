@@ -82,9 +82,15 @@ Public Class LicenseGenerator
         Return File.ReadAllText(filePath)
     End Function
 
-    ''' <summary>True when the serial checks for the licensee and product and the disk id is this machine's.</summary>
+    ''' <summary>
+    ''' True when the serial checks with the private key for the licensee and product and has not expired,
+    ''' and the disk id is this machine's (which must be known).
+    ''' </summary>
     Friend Function IsValidLicense(ByVal licensee As String, ByVal serial As String, ByVal licenseDriveID As String, ByVal productID As Guid) As Boolean
-        Return licensee <> "" AndAlso licenseDriveID = DriveID AndAlso New SerialNumberGenerator().ValidateSerial(serial, PrivateKey(), licensee, productID)
+        Dim key As String = PrivateKey()
+        Dim expire As Date
+        If licensee = "" OrElse key = "" OrElse DriveID = "" OrElse licenseDriveID <> DriveID Then Return False
+        Return New SerialNumberGenerator().ValidateSerial(serial, key, licensee, productID, expire) AndAlso expire >= Date.Today
     End Function
 
     Friend Sub StoreLicense(ByVal licensee As String, ByVal serial As String)
@@ -96,11 +102,14 @@ Public Class LicenseGenerator
         Me.Licensee = licensee
     End Sub
 
-    ''' <summary>True when the license stored under the registry key is valid here.</summary>
+    ''' <summary>True when the license stored under the registry key is valid here; its licensee is then Licensee.</summary>
     Friend Function StoredLicenseIsValid(ByVal productID As Guid) As Boolean
         Using key As RegistryKey = HiveKey().OpenSubKey(regKeyPath)
             If key Is Nothing Then Return False
-            Return IsValidLicense(CStr(key.GetValue("Licensee", "")), CStr(key.GetValue("SerialNumber", "")), CStr(key.GetValue("DriveID", "")), productID)
+            Dim licensee As String = CStr(key.GetValue("Licensee", ""))
+            If Not IsValidLicense(licensee, CStr(key.GetValue("SerialNumber", "")), CStr(key.GetValue("DriveID", "")), productID) Then Return False
+            Me.Licensee = licensee
+            Return True
         End Using
     End Function
 

@@ -23,8 +23,8 @@ Public Class frmValidate
     End Function
 
     ''' <summary>
-    ''' Reads a license file; only one whose serial checks for its licensee and the product's ID, made
-    ''' for this machine's disk id, is stored (a copy at LicenseFilePath, values under RegKeyPath).
+    ''' Reads a license file; only one whose unexpired serial checks for its licensee and the product's ID,
+    ''' made for this machine's disk id, is stored (a copy at LicenseFilePath, values under RegKeyPath).
     ''' </summary>
     ''' <returns>True when the license was stored</returns>
     Public Function Import(ByVal licenseFile As String) As Boolean

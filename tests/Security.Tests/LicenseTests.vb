@@ -52,7 +52,7 @@ Public Class LicenseTests
     End Function
 
     <Fact>
-    Public Sub CreateLicenseWritesTheRequestAndImportRefusesWhatIsNoLicense()
+    Public Sub CreateLicenseWritesTheRequestAndImportRefusesWhatIsNoValidLicense()
         Dim product As New TestProduct
         Using form As New ReqLicense(False, product)
             Dim license As String = "text wanted back"
@@ -86,6 +86,15 @@ Public Class LicenseTests
             xml.Save(altered)
             Assert.False(form.ImportLicense(altered))
             Assert.False(form.ImportLicense(Path.Combine(product.Folder, "missing.lic")))
+            Assert.True(Refused(form, product))
+
+            ' Nor one whose serial has expired, nor any while the program's key file is missing.
+            xml.<SerialNumber>.Value = New SerialNumberGenerator().CreateSerial("the program's own private key", "John Smith", product.ID, Date.Today.AddDays(-1), 0)
+            Dim expired As String = Path.Combine(product.Folder, "expired.lic")
+            xml.Save(expired)
+            Assert.False(form.ImportLicense(expired))
+            File.Delete(product.KeyFilePath)
+            Assert.False(form.ImportLicense(expired))
             Assert.True(Refused(form, product))
             Directory.Delete(product.Product, True)
         End Using
