@@ -1,7 +1,8 @@
 ''' <summary>
-''' Downloads a list of files into LocalDirectory on a background thread. The events are raised
-''' on the SynchronizationContext of the thread that called Start (the window's thread); where
-''' that thread has none, they are raised on the download thread.
+''' Downloads a list of files into LocalDirectory on a background thread. The events are sent to
+''' the SynchronizationContext of the thread that called Start (the window's thread), which handles
+''' each one while the state it reports holds; where that thread has none, they are raised on the
+''' download thread.
 ''' </summary>
 Public Class FileDownloader
 
@@ -103,7 +104,7 @@ Public Class FileDownloader
     End Property
 
     ''' <summary>
-    ''' Bytes a second of the current file.
+    ''' Bytes a second of the current file; time spent paused is not counted.
     ''' </summary>
     Public ReadOnly Property DownloadSpeed() As Double
         Get
@@ -192,12 +193,14 @@ Public Class FileDownloader
         If Not CanPause Then Return
         _isPaused = True
         _resume.Reset()
+        _watch.Stop()
         RaiseEvent StateChanged(Me, EventArgs.Empty)
     End Sub
 
     Public Sub [Resume]()
         If Not CanResume Then Return
         _isPaused = False
+        _watch.Start()
         _resume.Set()
         RaiseEvent StateChanged(Me, EventArgs.Empty)
     End Sub
@@ -290,13 +293,13 @@ Public Class FileDownloader
     End Sub
 
     ''' <summary>
-    ''' Raises an event on the thread that called Start.
+    ''' Raises an event on the thread that called Start, and waits until it is handled.
     ''' </summary>
     Private Sub Raise(ByVal raiseIt As Action)
         If _context Is Nothing Then
             raiseIt()
         Else
-            _context.Post(Sub(state) raiseIt(), Nothing)
+            _context.Send(Sub(state) raiseIt(), Nothing)
         End If
     End Sub
 End Class

@@ -76,17 +76,26 @@ Public Class FileDownloaderTests
     End Function
 
     ''' <summary>
-    ''' Starts with no SynchronizationContext, so the events come in order on the download thread;
-    ''' calls whileRunning after the first progress and waits for Completed or Canceled.
+    ''' A window's thread that is busy: Send runs at once, Post never runs.
     ''' </summary>
-    Private Shared Sub Run(ByVal downloader As FileDownloader, Optional ByVal whileRunning As Action = Nothing)
+    Private Class BusyWindowContext
+        Inherits SynchronizationContext
+        Public Overrides Sub Post(ByVal d As SendOrPostCallback, ByVal state As Object)
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' Starts on the given SynchronizationContext (none by default, so the events come in order on
+    ''' the download thread); calls whileRunning after the first progress and waits for Completed or Canceled.
+    ''' </summary>
+    Private Shared Sub Run(ByVal downloader As FileDownloader, Optional ByVal whileRunning As Action = Nothing, Optional ByVal context As SynchronizationContext = Nothing)
         Dim progressed As New ManualResetEvent(False)
         Dim ended As New ManualResetEvent(False)
         AddHandler downloader.ProgressChanged, Sub(s, e) progressed.Set()
         AddHandler downloader.Completed, Sub(s, e) ended.Set()
         AddHandler downloader.Canceled, Sub(s, e) ended.Set()
         Dim previous As SynchronizationContext = SynchronizationContext.Current
-        SynchronizationContext.SetSynchronizationContext(Nothing)
+        SynchronizationContext.SetSynchronizationContext(context)
         Try
             downloader.Start()
         Finally
@@ -108,8 +117,13 @@ Public Class FileDownloaderTests
                                                    totalPercentage = Math.Max(totalPercentage, downloader.TotalPercentage)
                                                End Sub
         AddHandler downloader.Completed, Sub(s, e) completed += 1
+        Dim started As String = ""
+        AddHandler downloader.FileDownloadStarted, Sub(s, e) started &= downloader.CurrentFile.Name & ":" & downloader.CurrentFileSize & " "
 
-        Run(downloader)
+        ' The window handles each event before the download goes on, while the state it reads holds.
+        Run(downloader, context:=New BusyWindowContext)
+
+        Assert.Equal("one.bin:200000 two.bin:3000 ", started)
 
         Assert.Equal(1, completed)
         Assert.Equal("", downloader.ErrorString)
