@@ -21,6 +21,7 @@ Public Class CryptoTests
         Assert.False(Crypto.CompareHash("пароли", hashed))
         ' A stored value of another length never matches.
         Assert.False(Crypto.CompareHash("пароль", Convert.ToBase64String(New Byte(39) {})))
+        Assert.Throws(Of FormatException)(Function() Crypto.CompareHash("пароль", "not base64!"))
     End Sub
 
     <Fact>

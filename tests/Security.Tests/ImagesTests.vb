@@ -71,6 +71,11 @@ Public Class ImagesTests
             stream.Position = 0
             Assert.Equal(New Size(8, 4), Image.FromStream(stream).Size)
         End Using
+        ' A GIF is indexed, and the resized copy is still drawn.
+        Using gif As New MemoryStream
+            TwoColours().Save(gif, ImageFormat.Gif)
+            Assert.Equal(New Size(4, 2), Convertor.ConvertImage(Image.FromStream(gif), 90, 4, 2).Size)
+        End Using
 
         Dim codec As ImageCodecInfo = Lanvavel.WPF.Graphics.Helper.GetEncoder(ImageFormat.Png)
         Using stream As New MemoryStream

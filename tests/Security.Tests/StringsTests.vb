@@ -47,7 +47,9 @@ Public Class StringsTests
         Assert.Null(Strs.StringToArray(""))
         Assert.Equal("a,b,", Strs.ArrayToString({"a", "b"}, ","))
         Assert.Equal("a", Strs.Trim("--a--", "-"))
+        Assert.Equal("c", Strs.Trim("abc", "ab"))
         Assert.Equal(2, Strs.CountSubstringInString("a,b,c", ","))
+        Assert.Equal(3, Strs.CountSubstringInString("one two one three one", "one"))
         Assert.Equal(0, Strs.CountSubstringInString("abc", "x"))
         Assert.Equal({"a", "b", "c"}, Strs.AddArray({"a"}, {"b", "c"}))
         Dim b As String() = {"b"}
@@ -63,6 +65,9 @@ Public Class StringsTests
         Assert.Equal(2, table.Count)
         Assert.Equal("v", table("key"))
         Assert.Equal("x", table("x"))
+        Dim listTable As Hashtable = Nothing
+        Strs.ArrayToHashTable(New ArrayList From {"a|1", "b"}, listTable)
+        Assert.Equal({"|1", "b"}, {listTable("a"), listTable("b")})
         Dim rows As String() = Strs.HashTableToArray(table, "=")
         Array.Sort(rows)
         Assert.Equal({"key=v", "x=x"}, rows)
@@ -126,7 +131,7 @@ Public Class StringsTests
 
     <Fact>
     Public Sub RussianIsTransliterated()
-        Assert.Equal("Kolbasa SHyka JandAIN1 x", Strs.RusToLat("Колбаса Щука: Ж&Я#1\x"))
+        Assert.Equal("Kolbasa SHuka JandAIN1 x", Strs.RusToLat("Колбаса Щука: Ж&Я#1\x"))
         Assert.Equal("a\b", Strs.RusToLat("а\б", True))
         ' RusToLat2 reads Windows-1251 text whose bytes were taken as Latin-1 characters.
         UnderRussianCulture(Sub() Assert.Equal(Strs.RusToLat(Alphabet & ":\"), Strs.RusToLat2(Strs.BytesToString(Strs.StringToBytes(Alphabet & ":\"), True))))

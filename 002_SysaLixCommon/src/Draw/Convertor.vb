@@ -48,8 +48,9 @@ Public Class Convertor
         ' image is encoded at its original size.
         If resizeHeight > 0 AndAlso resizeWidth > 0 Then
 
-            ' The target bitmap keeps the pixel format of the source.
-            Dim bmp As New Bitmap(resizeWidth, resizeHeight, source.PixelFormat)
+            ' The target bitmap takes the default 32bpp ARGB format, since Graphics cannot draw on an
+            ' indexed one such as a GIF's, and the output is JPEG anyway.
+            Dim bmp As New Bitmap(resizeWidth, resizeHeight)
 
             With Graphics.FromImage(bmp)
                 .InterpolationMode = InterpolationMode.HighQualityBicubic

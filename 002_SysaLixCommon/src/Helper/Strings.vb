@@ -264,7 +264,7 @@ Namespace Helper
                         If Not hashTable.ContainsKey(name) Then hashTable.Add(name, value)
                     Else
                         name = array(i)
-                        If Not hashTable.ContainsKey(name) Then hashTable.Add(name, value)
+                        If Not hashTable.ContainsKey(name) Then hashTable.Add(name, name)
                     End If
                 Next
                 Return hashTable
@@ -689,7 +689,8 @@ Namespace Helper
         End Function
         ''' <summary>
         ''' Counts non-overlapping occurrences as the number of split pieces minus one. For example,
-        ''' "a,b,c" with "," gives 2.
+        ''' "a,b,c" with "," gives 2. subString is appended so that the text always ends in one, and
+        ''' a match at the very end still leaves a piece before it.
         ''' </summary>
         Public Shared Function CountSubstringInString(ByVal text As String, ByVal subString As String) As Integer
             ' Return Nothing in an Integer function gives 0. That covers null or empty arguments
@@ -699,7 +700,7 @@ Namespace Helper
             End If
             Dim arrString As String() = {""}
             Try
-                Split(text, subString, arrString)
+                Split(text & subString, subString, arrString)
                 Return arrString.GetUpperBound(0)
             Catch x As Exception
                 Throw New Exception("Ошибка в CountstringInString (Подсчет количества вхождений подстроки в строке)" & vbCrLf & _
@@ -782,7 +783,7 @@ Namespace Helper
                     Return input
                 End If
                 If input.IndexOf(trimString) = 0 Then input = input.Substring(trimString.Length)
-                If input.Length >= 1 AndAlso input.IndexOf(trimString, input.Length - trimString.Length) = input.Length - trimString.Length Then _
+                If input.Length >= trimString.Length AndAlso input.IndexOf(trimString, input.Length - trimString.Length) = input.Length - trimString.Length Then _
                                                                                                 input = input.Substring(0, input.Length - trimString.Length)
                 ' The return value is discarded. The nested call still finishes the job because it
                 ' updates input through ByRef.
@@ -989,7 +990,7 @@ Namespace Helper
                 rusString = Replace(rusString, "р", "r")
                 rusString = Replace(rusString, "с", "s")
                 rusString = Replace(rusString, "т", "t")
-                rusString = Replace(rusString, "у", "y")
+                rusString = Replace(rusString, "у", "u")
                 rusString = Replace(rusString, "ф", "f")
                 rusString = Replace(rusString, "х", "h")
                 rusString = Replace(rusString, "ц", "tc")
@@ -1083,7 +1084,7 @@ Namespace Helper
                 rusString = Replace(rusString, "ð", "r")
                 rusString = Replace(rusString, "ñ", "s")
                 rusString = Replace(rusString, "ò", "t")
-                rusString = Replace(rusString, "ó", "y")
+                rusString = Replace(rusString, "ó", "u")
                 rusString = Replace(rusString, "ô", "f")
                 rusString = Replace(rusString, "õ", "h")
                 rusString = Replace(rusString, "ö", "tc")

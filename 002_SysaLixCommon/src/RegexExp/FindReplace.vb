@@ -375,7 +375,7 @@ Namespace RegexExp
 				Dim objMatch As Match = rRegexs.Match(m_TextToParse)
 
 				Dim strRowString As String
-                Dim sArray() As String = {""}
+                Dim sArray() As String = Nothing
 				Dim iCounter As Short = -1
 				While objMatch.Success
 					' Zero-length matches are skipped, so patterns that can match empty input do

@@ -107,11 +107,11 @@ Public Class Crypto
     ''' </summary>
     Public Shared Function CompareHash(ByVal clearText As String, ByVal hashedText As String) As Boolean
         Dim saltValue() As Byte = New Byte(HASH_SALT_SIZE - 1) {}
-        Dim hashedTextAndSalt() As Byte = Nothing
-        Dim hashValue() As Byte = Nothing
-        Dim tempTextClear() As Byte = Nothing
-        Dim tempTextAndSalt() As Byte = Nothing
-        Dim computedHash() As Byte = Nothing
+        Dim hashedTextAndSalt() As Byte = {}
+        Dim hashValue() As Byte = {}
+        Dim tempTextClear() As Byte = {}
+        Dim tempTextAndSalt() As Byte = {}
+        Dim computedHash() As Byte = {}
         Dim doCompare As Boolean = False
 
         Try
