@@ -54,6 +54,9 @@ Public Class ConfigTests
                 form.Show()
                 Assert.Equal(New Drawing.Size(600, 400), form.Size)
                 Dim find = Function(name As String) form.Controls.Find(name, True)(0)
+                Assert.Equal({"&Undo All", "&Update Item"}, {find("cmdUndo").Text, find("cmdUpdate").Text})
+                Dim tips As ToolTip = CType(form.GetType().GetProperty("ToolTip", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), ToolTip)
+                Assert.Equal("Restore old config file", tips.GetToolTip(find("cmdUndo")))
                 Dim list As ListView = CType(find("lvSettings"), ListView)
                 Assert.Equal({"AppConfigFormHeight", "AppConfigFormWidth", "Color", "Size"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
                 list.Items(2).Selected = True
@@ -68,8 +71,11 @@ Public Class ConfigTests
 
                 CType(find("cmdUndo"), Button).PerformClick()
                 Assert.Equal(original, System.IO.File.ReadAllText(file))
+                form.Width = 520
                 form.Close()
             End Using
+            ' Closing saves the geometry that Load reads.
+            Assert.Equal("520", New SysaLix.Common.XML.AppSettings(file, "appSettings").GetValue("AppConfigFormWidth"))
         Finally
             Directory.Delete(dir, True)
         End Try
@@ -78,7 +84,8 @@ Public Class ConfigTests
     <Fact>
     Public Sub ErrorFormShowsTheInnermostErrorAndCopiesItWithTheStack()
         Dim details As String = Nothing
-        FixIt.countError = 0
+        ' Tags numbered past 10 are found as well.
+        FixIt.countError = 11
         Try
             Try
                 Throw New IOException("disk is full")

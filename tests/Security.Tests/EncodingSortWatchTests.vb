@@ -33,6 +33,8 @@ Public Class EncodingSortWatchTests
         File.WriteAllText(source, "Привет", Encoding.GetEncoding(1251))
         Assert.Equal("Привет", Converter.FileEncodeDecode(source, target, Encode.ANSI, CodePage.CYRILLIC_WINDOWS, Encode.ANSI, CodePage.CYRILLIC_KOI8_R))
         Assert.Equal(Encoding.GetEncoding(20866).GetBytes("Привет"), File.ReadAllBytes(target))
+        ' A missing source gives the error that StringBuilderToFile builds.
+        Assert.Contains("Error in Streams.StringBuilderToFile", Assert.Throws(Of Exception)(Function() Converter.FileEncodeDecode(Path.Combine(dir, "none.txt"), target, Encode.ANSI, CodePage.CYRILLIC_WINDOWS, Encode.ANSI, CodePage.CYRILLIC_KOI8_R)).Message)
         Assert.Equal(866, Converter.GetEncodingIs(Encode.ANSI, CodePage.CYRILLIC_DOS).CodePage)
         Assert.Equal(1252, Converter.GetEncodingIs(Encode.ANSI, CodePage.DEFAULT).CodePage)
         Assert.Same(Encoding.UTF8, Converter.GetEncodingIs(Encode.UTF8, CodePage.DEFAULT))

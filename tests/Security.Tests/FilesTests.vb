@@ -89,6 +89,7 @@ Public Class FilesTests
         Assert.Equal(Win1251.GetBytes("Привет"), File.ReadAllBytes(p))
         writer.StringBuilderToFile(New StringBuilder("Привет"), p, Encoding.Unicode)
         Assert.Equal(Encoding.Unicode.GetPreamble().Concat(Encoding.Unicode.GetBytes("Привет")), File.ReadAllBytes(p))
+        Assert.StartsWith("Error in Streams.StringBuilderToFile", Assert.Throws(Of Exception)(Sub() writer.StringBuilderToFile(Nothing, p, Encoding.UTF8)).Message)
     End Sub
 
     <Fact>
@@ -120,6 +121,9 @@ Public Class FilesTests
         Dim a As String = MakeFile(Path.Combine("src", "a.txt"), "A")
         MakeFile(Path.Combine("src", "skip.log"), "L")
         MakeFile(Path.Combine("src", "sub", "b.txt"), "B")
+        ' A file without an extension and a folder with a dot in its name.
+        MakeFile(Path.Combine("src", "notes"), "N")
+        MakeFile(Path.Combine("src", "v1.0", "c.txt"), "C")
         Dim copy As String = Path.Combine(dir, "copy", "a.txt")
         Assert.True(FilesAndDir.CopyFile(a, copy))
         File.WriteAllText(a, "A2")
@@ -128,11 +132,13 @@ Public Class FilesTests
         Assert.False(File.Exists(copy & ".bak"))
         Assert.False(FilesAndDir.CopyFile(Path.Combine(src, "none.txt"), copy))
         FilesAndDir.CopyDirRecurse(src, Path.Combine(dir, "tree"), ".txt")
-        Assert.Equal({"a.txt", "b.txt"}, Names(Directory.GetFiles(Path.Combine(dir, "tree"), "*", SearchOption.AllDirectories)))
+        Assert.Equal({"a.txt", "b.txt", "c.txt"}, Names(Directory.GetFiles(Path.Combine(dir, "tree"), "*", SearchOption.AllDirectories)))
+        FilesAndDir.CopyDirRecurse(src, Path.Combine(dir, "whole"))
+        Assert.Equal({"a.txt", "b.txt", "c.txt", "notes", "skip.log"}, Names(Directory.GetFiles(Path.Combine(dir, "whole"), "*", SearchOption.AllDirectories)))
         Dim folders As String = Path.Combine(dir, "folders")
         Directory.CreateDirectory(folders)
         FilesAndDir.CopyFolders(0, New DirectoryInfo(src).GetFileSystemInfos(), folders & "\")
-        Assert.Equal({"a.txt", "b.txt", "skip.log"}, Names(Directory.GetFiles(folders, "*", SearchOption.AllDirectories)))
+        Assert.Equal({"a.txt", "b.txt", "c.txt", "notes", "skip.log"}, Names(Directory.GetFiles(folders, "*", SearchOption.AllDirectories)))
         Assert.Equal("B", File.ReadAllText(Path.Combine(folders, "sub", "b.txt")))
     End Sub
 
@@ -151,7 +157,9 @@ Public Class FilesTests
         Dim moved As String = Path.Combine(dir, "m", "big.bin")
         Assert.True(FilesAndDir.MoveFile(locked, moved))
         Assert.Equal(data, File.ReadAllBytes(moved))
-        Assert.False(FilesAndDir.MoveFile(locked, Path.Combine(dir, "none.bin")))
+        ' A missing source leaves the destination as it was.
+        Assert.False(FilesAndDir.MoveFile(locked, big))
+        Assert.Equal(data.Take(100), File.ReadAllBytes(big))
         Dim backup As String = Path.Combine(dir, "bkp")
         Assert.True(FilesAndDir.MoveAllFilesToBackup(Path.Combine(dir, "m"), backup))
         Assert.Equal({"big.bin"}, Names(Directory.GetFiles(backup)))
@@ -164,8 +172,12 @@ Public Class FilesTests
         Dim tmp As String = Path.Combine(dir, "tmpfolder")
         Dim keep As String = MakeFile(Path.Combine("tmpfolder", "keep.txt"), "k")
         MakeFile(Path.Combine("tmpfolder", "a_tmp.txt"), "t")
+        Dim deep As String = MakeFile(Path.Combine("tmpfolder", "sub", "b_tmp.txt"), "t")
         FilesAndDir.KillTmpFiles("tmp", tmp)
         Assert.Equal({keep}, Directory.GetFiles(tmp))
+        Assert.True(File.Exists(deep))
+        FilesAndDir.KillTmpFiles("tmp", tmp, True)
+        Assert.Equal({keep}, Directory.GetFiles(tmp, "*", SearchOption.AllDirectories))
         Dim logs As String = Path.Combine(dir, "logs")
         For Each n As String In {"2020-01.log", "2020-03.log", "2020-02.log", "note.txt"}
             MakeFile(Path.Combine("logs", n), n)
@@ -225,7 +237,7 @@ Public Class FilesTests
 
     <Fact>
     Public Sub PathHelpersBuildParentRelativeRootAndSafeNames()
-        Assert.Equal(Path.DirectorySeparatorChar & "b", FilesAndDir.GetParentDirectoryName(Path.Combine(dir, "a", "b", "f.txt")))
+        Assert.Equal("b", FilesAndDir.GetParentDirectoryName(Path.Combine(dir, "a", "b", "f.txt")))
         Dim root As String = "C:\site"
         Assert.Equal("../../img/x.png", FilesAndDir.GetRelativePathFromCurrentFile("C:\site\a\b\page.htm", "C:\site\img\x.png", root))
         Assert.Equal("", FilesAndDir.GetRelativePathFromCurrentFile("C:\site\x.htm", "C:\site\x.htm", root))
@@ -234,9 +246,8 @@ Public Class FilesTests
         Assert.Equal("", FilesAndDir.BackToRoot("C:\a\b\", 3))
         Assert.Equal("C:\x\", FilesAndDir.AppendTerminalBackSlash("C:\x\\"))
         Assert.Equal("abc.txt", FilesAndDir.GetSafeFileName("a:b,c?.txt"))
-        ' True means the name passed.
-        Assert.True(FilesAndDir.IsBadFileName("good.txt"))
-        Assert.False(FilesAndDir.IsBadFileName("a/b.txt"))
+        Assert.False(FilesAndDir.IsBadFileName("good.txt"))
+        Assert.True(FilesAndDir.IsBadFileName("a/b.txt"))
     End Sub
 
     <Fact>

@@ -26,13 +26,13 @@ Public Class LoggingTests
         Return file
     End Function
 
-    ''' <summary>Config of ShowError with every sink on for the given masks.</summary>
+    ''' <summary>Config of ShowError with every sink on for the given masks; no LogFileSize, so the text log keeps 500000 bytes.</summary>
     Private Shared Function SinksConfig(ByVal dir As String, ByVal rssLevel As String, ByVal cyclicLevel As String, ByVal logLevel As String, ByVal eventLevel As String, Optional ByVal switch As String = "True") As String
         Return WriteConfig(dir, "RSS", switch, "RSSMessageTypeLevel", rssLevel, "RssFileNamer", Path.Combine(dir, "feed.xml"),
             "RSSfeedTitle", "App feed", "RSSfeedLink", "http://localhost/", "RSSfeedDescription", "errors", "RSSitemTitle", "App",
             "RSSitemLink", "http://localhost/item", "RSSAuthor", "admin", "RSSFileSize", "100000",
             "CyclicLog", switch, "CyclicMessageTypeLevel", cyclicLevel, "CyclicLogFileName", Path.Combine(dir, "cyclic.log"), "CyclicLogFileSize", "2000",
-            "Log", switch, "LogMessageTypeLevel", logLevel, "LogFileName", Path.Combine(dir, "app.log"), "LogFileSize", "100000",
+            "Log", switch, "LogMessageTypeLevel", logLevel, "LogFileName", Path.Combine(dir, "app.log"),
             "Event", switch, "EventMessageTypeLevel", eventLevel, "EventSource", "SecTestSource")
     End Function
 

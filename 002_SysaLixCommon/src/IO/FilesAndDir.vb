@@ -120,9 +120,9 @@ Namespace IO
             ' depth. destinationPath must end with a backslash because names are appended
             ' directly.
             Try
-                ' An entry with an empty extension is handled as a folder, and the cast below
-                ' needs it to be a DirectoryInfo.
-                If fileInfo(fileCount).Extension = "" Then 'folder
+                ' Folders and files are told apart by their type, so a file without an extension
+                ' or a folder with a dot in its name is copied as what it is.
+                If TypeOf fileInfo(fileCount) Is DirectoryInfo Then 'folder
                     Dim newDirInfo As DirectoryInfo = CType(fileInfo(fileCount), DirectoryInfo)
                     Dim filesInfo() As System.IO.FileSystemInfo
                     System.IO.Directory.CreateDirectory(destinationPath & newDirInfo.Name)
@@ -151,7 +151,7 @@ Namespace IO
         ''' <param name="isOverWrite">не обязательный параметр, если не задан - файлы перезаписываем если
         ''' true - то тольуо новые файлые</param>
         ''' <remarks></remarks>
-        Public Shared Sub CopyDirRecurse(ByVal sourcePath As String, ByVal destinationPath As String, Optional ByVal filter As String = ".*", Optional ByVal isOverWrite As Boolean = True)
+        Public Shared Sub CopyDirRecurse(ByVal sourcePath As String, ByVal destinationPath As String, Optional ByVal filter As String = "*", Optional ByVal isOverWrite As Boolean = True)
             ' A missing source folder makes the method do nothing and raise nothing.
             sourcePath = AppendTerminalBackSlash(sourcePath)
             If Directory.Exists(sourcePath) Then
@@ -162,9 +162,9 @@ Namespace IO
                     destinationPath = AppendTerminalBackSlash(destinationPath)
                     For Each fsInfo In newDirInfo.GetFileSystemInfos
                         ' Files pass through AcceptFile with filter as a space-separated extension
-                        ' list. The default ".*" matches any extension that starts with a dot, so
-                        ' files without an extension are skipped. The copy goes through CopyFile,
-                        ' which keeps the old target as .bak until it succeeds.
+                        ' list. The default "*" matches every file, one without an extension too.
+                        ' The copy goes through CopyFile, which keeps the old target as .bak until
+                        ' it succeeds.
                         If TypeOf fsInfo Is FileInfo Then
                             'файл
                             If AcceptFile(fsInfo.FullName, filter, True) Then
@@ -323,8 +323,8 @@ Namespace IO
         Public Shared Sub KillTmpFiles(ByVal killMask As String, ByVal folderPath As String, _
                                        Optional ByVal isRecursive As Boolean = False)
             Try
-                ' Only files directly in folderPath are examined.
-                Dim listOfFiles() As String = System.IO.Directory.GetFiles(folderPath)
+                ' With isRecursive the files of the subfolders are examined too.
+                Dim listOfFiles() As String = System.IO.Directory.GetFiles(folderPath, "*", If(isRecursive, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly))
                 For zz As Integer = 0 To listOfFiles.GetUpperBound(0)
                     ' The test runs on the file name without its extension, and an empty killMask
                     ' selects every file.
@@ -1003,10 +1003,9 @@ Namespace IO
             Try
                 ' CreateDirectory does nothing when the target folder exists.
                 Directory.CreateDirectory(Path.GetDirectoryName(destinationFileName))
-                ' The destination is removed first because File.Move does not overwrite. This runs
-                ' before the source check.
-                FileDelete(destinationFileName)
                 If File.Exists(sourceFileName) Then
+                    ' The destination is removed first because File.Move does not overwrite.
+                    FileDelete(destinationFileName)
                     File.Move(sourceFileName, destinationFileName)
                     Return True
                 End If
@@ -1498,11 +1497,9 @@ Namespace IO
         Public Shared Function GetParentDirectoryName(ByVal fileName As String) As String
             Try
                 Dim parentDirectory As String = Path.GetDirectoryName(fileName)
-                Dim endDirC As String = Path.GetDirectoryName(parentDirectory)
-                ' Worked: "C:\a\b\f.txt" gives parent "C:\a\b" and grandparent "C:\a", so the
-                ' result is "\b" with its leading backslash. For a file directly under a drive
-                ' root the grandparent is Nothing, and Replace raises, which is rethrown.
-                Return parentDirectory.Replace(endDirC, "")
+                ' Worked: "C:\a\b\f.txt" gives parent "C:\a\b", so the result is "b". For a file
+                ' directly under a drive root the result is "".
+                Return Path.GetFileName(parentDirectory)
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.GetParentDirectoryName (Из полного пути файла возвращаю только " & _
                                     "имя родительской папки)" & vbCrLf & _
@@ -1678,15 +1675,15 @@ Namespace IO
             Try
                 badChars = Split(charsString, ",")
                 For L = 0 To UBound(badChars)
-                    ' Returns False at the first listed character and True when none occurs, so
-                    ' True means the name passed. Commas are not tested here, unlike in
+                    ' Returns True at the first listed character and False when none occurs, so
+                    ' True means the name is bad. Commas are not tested here, unlike in
                     ' GetSafeFileName.
                     If fileName.IndexOf(badChars(L)) >= 0 Then
-                        Return False
+                        Return True
                     End If
                 Next L
 
-                Return True
+                Return False
             Catch ex As Exception
                 methodName = MethodBase.GetCurrentMethod.Name
                 Throw New Exception("ErrorIn " & methodName & " " + _

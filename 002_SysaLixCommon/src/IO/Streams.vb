@@ -169,8 +169,8 @@ Namespace IO
       If strBuilder Is Nothing OrElse fileName Is Nothing OrElse fileName = String.Empty Then
         Throw New Exception("Error in Streams.StringBuilderToFile" & vbCrLf & _
                             "details :" & vbCrLf & _
-                            "strBuilder = " & strBuilder.ToString & vbCrLf & _
-                            "fileName  = " & fileName.ToString & vbCrLf & _
+                            "strBuilder = " & strBuilder?.ToString & vbCrLf & _
+                            "fileName  = " & fileName & vbCrLf & _
                             "encoding  = " & encoding.ToString & vbCrLf & _
                             "codePage  = " & codePage.ToString)
       End If
@@ -216,9 +216,9 @@ Namespace IO
       If strBuilder Is Nothing OrElse fileName Is Nothing OrElse fileName = String.Empty Then
         Throw New Exception("Error in Streams.StringBuilderToFile" & vbCrLf & _
                             "details :" & vbCrLf & _
-                            "strBuilder = " & strBuilder.ToString & vbCrLf & _
-                            "fileName  = " & fileName.ToString & vbCrLf & _
-                            "encoding  = " & encoding.ToString)
+                            "strBuilder = " & strBuilder?.ToString & vbCrLf & _
+                            "fileName  = " & fileName & vbCrLf & _
+                            "encoding  = " & encoding?.ToString)
       End If
 
       Try

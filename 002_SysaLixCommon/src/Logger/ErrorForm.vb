@@ -82,9 +82,10 @@ Public Class ErrorForm
         If ClipboardMsg.IndexOf("<StackTrace/>") < 0 Then
             txtFirstError.Text = ClipboardMsg
         Else
-            ' Tags <0> through <10> are tried in order. The first non-empty block becomes the main
-            ' message; an unfound index leaves psTmp empty, so the search goes on.
-            For piCount = 0 To 10
+            ' Tags <0> through <FixIt.countError>, the numbers ErrorDetails has handed out, are tried
+            ' in order. The first non-empty block becomes the main message; an unfound index leaves
+            ' psTmp empty, so the search goes on.
+            For piCount = 0 To FixIt.countError
                 psTmp = poFindReplace.GetOneMatch("<" & piCount & ">.*?</" & piCount & ">", False, FindReplace.regexExpOptions.CMSWC)
                 If psTmp <> "" Then
                     ' Each matched block is cut out of ClipboardMsg, so what is left at the end is
@@ -107,7 +108,7 @@ Public Class ErrorForm
                 End If
             Next
             ' Stack blocks start right after the index used for the main message. If none of 0 to
-            ' 10 matched, the loop ended at 11, so this starts at 12.
+            ' countError matched, the loop ended at countError + 1, so this starts one past it.
             piCount += 1
             For piCount = piCount To 999
                 psTmp = poFindReplace.GetOneMatch("<" & piCount & ">.*?</" & piCount & ">", False, FindReplace.regexExpOptions.CMSWC)

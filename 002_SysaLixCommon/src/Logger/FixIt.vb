@@ -471,9 +471,8 @@ Public Class FixIt
                     End If
                     FixIt.WriteMessage(LogName, message, messageType)
                     Try
-                        ' 500000 applies only when the value fails to convert; a missing key gives
-                        ' 0, so every write moves the file to .bak.
-                        LogFileSize = CInt(GetValueFromAppConfig("LogFileSize"))
+                        ' 500000 applies when the key is missing or its value fails to convert.
+                        LogFileSize = CInt(If(GetValueFromAppConfig("LogFileSize"), "500000"))
                     Catch e As Exception
                         LogFileSize = 500000
                     End Try

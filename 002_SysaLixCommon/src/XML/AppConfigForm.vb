@@ -128,6 +128,8 @@ Public Class AppConfigForm
 
     Private Sub AppConfigForm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         UnloadConfigSettings(True)
+        ' The geometry keys read on Load are written back here.
+        FormParameters(FormOptions.Save)
     End Sub
 
     Private Sub cmdUnload_Click(ByVal sender As Object, ByVal e As EventArgs)
@@ -516,6 +518,11 @@ Public Class AppConfigForm
 
 
     Private Sub prepareHelp()
+        Me.ToolTip.SetToolTip(Me.cmdUndo, Global.SysaLix.Common.Strings.TTcmdUndo)
+        Me.cmdUndo.Text = Global.SysaLix.Common.Strings.cmdUndo
+        Me.ToolTip.SetToolTip(Me.cmdUpdate, Global.SysaLix.Common.Strings.TTcmdUpdate)
+        Me.cmdUpdate.Text = Global.SysaLix.Common.Strings.cmdUpdate
+        Me.ToolTip.SetToolTip(Me.lvSettings, Global.SysaLix.Common.Strings.TTlvSettings)
     End Sub
 
     Private Sub listViewClick(ByVal row As Integer)
