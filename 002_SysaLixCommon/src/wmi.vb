@@ -75,11 +75,10 @@ Public Class WMI
          objWMIService = New ManagementObjectSearcher("SELECT * FROM Win32_UserAccount")
          Try
             For Each prop As ManagementObject In objWMIService.Get()
-               wmi_osi.UserAccountDescription = prop("Description").ToString
-               wmi_osi.UserAccountCaption = prop("Caption").ToString
-               If wmi_osi.UserAccountCaption = USERDOMAIN & "\" & UserName Then
-                  If wmi_osi.UserAccountDescription = "" Then
-                  End If
+               If prop("Caption").ToString = USERDOMAIN & "\" & UserName Then
+                  wmi_osi.UserAccountDescription = prop("Description").ToString
+                  wmi_osi.UserAccountCaption = prop("Caption").ToString
+                  Exit For
                End If
             Next prop
          Catch ex As Exception

@@ -1,5 +1,5 @@
 ' Stand-in for Windows' WMI (System.Management) on machines without it, such as Linux under Mono.
-' It answers the WQL that SysaLix.Common.WMI sends (SELECT props FROM class [WHERE prop = 'value'])
+' It answers the WQL that SysaLix.Common.WMI sends (SELECT * FROM class)
 ' from this machine's own facts, read when asked from /etc, /proc and /sys. A class with nothing
 ' to report here gives no instances; a class it does not know throws ManagementException.
 Imports System.IO
@@ -19,21 +19,9 @@ Public Class ManagementObjectSearcher
    End Sub
 
    Public Function [Get]() As ManagementObjectCollection
-      Dim m As Match = Regex.Match(queryString, "^\s*SELECT\s+(.+?)\s+FROM\s+(\w+)(?:\s+WHERE\s+(\w+)\s*=\s*'([^']*)')?\s*$", RegexOptions.IgnoreCase)
+      Dim m As Match = Regex.Match(queryString, "^\s*SELECT\s+\*\s+FROM\s+(\w+)\s*$", RegexOptions.IgnoreCase)
       If Not m.Success Then Throw New ManagementException("Invalid query")
-      Dim found As New List(Of ManagementObject)
-      For Each obj As ManagementObject In Instances(m.Groups(2).Value)
-         If m.Groups(3).Success AndAlso Not String.Equals(CStr(obj(m.Groups(3).Value)), m.Groups(4).Value, StringComparison.OrdinalIgnoreCase) Then Continue For
-         If m.Groups(1).Value.Trim() <> "*" Then
-            Dim props As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-            For Each name As String In m.Groups(1).Value.Split(","c)
-               props(name.Trim()) = obj(name.Trim())
-            Next
-            obj = New ManagementObject(obj.Path, props)
-         End If
-         found.Add(obj)
-      Next
-      Return New ManagementObjectCollection(found)
+      Return New ManagementObjectCollection(Instances(m.Groups(1).Value))
    End Function
 
    Private Function Instances(ByVal className As String) As List(Of ManagementObject)
@@ -58,14 +46,14 @@ Public Class ManagementObjectSearcher
                   pnp &= Path.GetFileName(dir)
                End If
                Dim mac As String = Read(dir & "/address")
-               Add(list, className, 1, "DeviceID", Read(dir & "/ifindex"), "Name", Path.GetFileName(dir),
-                   "PNPDeviceID", pnp, "MACAddress", If(mac Is Nothing, Nothing, mac.ToUpperInvariant()))
+               Add(list, className, 1, "DeviceID", Read(dir & "/ifindex"), "PNPDeviceID", pnp,
+                   "MACAddress", If(mac Is Nothing, Nothing, mac.ToUpperInvariant()))
             Next
 
          Case "root\cimv2:win32_useraccount"
             For Each f As String() In Fields("/etc/passwd")
                Add(list, className, 2, "Domain", Environment.MachineName, "Name", f(0),
-                   "Caption", Environment.MachineName & "\" & f(0), "Description", f(4).Split(","c)(0), "SID", "S-1-22-1-" & f(2))
+                   "Caption", Environment.MachineName & "\" & f(0), "Description", f(4).Split(","c)(0))
             Next
 
          Case "root\cimv2:win32_accountsid"
@@ -87,8 +75,7 @@ Public Class ManagementObjectSearcher
             Next
             For Each mount As String() In Mounts()
                If diskFs.Contains(mount(2)) Then
-                  Add(list, className, 1, "DeviceID", mount(1), "FileSystem", mount(2),
-                      "VolumeSerialNumber", FindValue("/run/udev/data/b" & mount(0), "E:ID_FS_UUID="))
+                  Add(list, className, 1, "DeviceID", mount(1), "VolumeSerialNumber", FindValue("/run/udev/data/b" & mount(0), "E:ID_FS_UUID="))
                End If
             Next
 
@@ -113,7 +100,7 @@ Public Class ManagementObjectSearcher
          Case "root\cimv2:win32_process"
             For Each p As Process In Process.GetProcesses()
                Try
-                  Add(list, className, 1, "Handle", CStr(p.Id), "Name", p.ProcessName, "ProcessId", p.Id, "WorkingSetSize", p.WorkingSet64)
+                  Add(list, className, 1, "Handle", CStr(p.Id), "Name", p.ProcessName, "WorkingSetSize", p.WorkingSet64)
                Catch ex As InvalidOperationException
                   ' The process ended meanwhile.
                End Try

@@ -56,7 +56,9 @@ Public Class DevEnvTests
 
     <Fact>
     Public Sub TestStubsAreMadeForEachDocumentedProcedureAndTheMissingOnesFound()
-        Dim tests As ArrayList = Helper.GetTestsProcedures(Source)
+        ' A documented field above Add must not lend Add its summary.
+        Dim tests As ArrayList = Helper.GetTestsProcedures(Source.Replace("    ''' <summary>" & vbCrLf & "    ''' Adds",
+            "    ''' <summary> Count </summary>" & vbCrLf & "    Public Count As Integer" & vbCrLf & "    ''' <summary>" & vbCrLf & "    ''' Adds"))
         Assert.Equal({"SetUp", "TearDown", "Save", "Add"}, tests.ToArray().Select(Function(t) CStr(CObj(t).methodName)).ToArray())
         Dim saveTest As String = CObj(tests(2)).methodTest
         Assert.StartsWith("#Region ""SaveTest Writes the total.""" & vbCrLf, saveTest)
@@ -108,9 +110,14 @@ Public Class DevEnvTests
             File.WriteAllText(sourceFile, Source)
             File.WriteAllText(projectFile, "<Project>" & vbCrLf & "  <PropertyGroup>" & vbCrLf & "    <RootNamespace>My.App</RootNamespace>" & vbCrLf & "  </PropertyGroup>" & vbCrLf & "</Project>" & vbCrLf)
             Dim info As Helper.ProcedureInfo = Helper.GetAllProcedureInfo(add, sourceFile, projectFile)
-            Assert.Equal({"My.App", "Tools", "My.App.Tools", "Calculator", "Add", "a, b", "0"},
-                         {info.RootNameSpace, info.ClassNameSpace, info.ClassNameSpaceFull, info.ClassName, info.ProcedureName, info.VariablesList, info.ProcedureType})
+            Assert.Equal({"My.App", "Tools", "My.App.Tools", "Calculator", "Add", "a, b", "0", "Adds two numbers.", "Adds two numbers."},
+                         {info.RootNameSpace, info.ClassNameSpace, info.ClassNameSpaceFull, info.ClassName, info.ProcedureName, info.VariablesList, info.ProcedureType,
+                          info.Summary, info.SummaryFirstLine})
             Assert.True(info.IsCommentValid)
+            ' name="x", as Visual Studio writes it, and a handler whose sender and e are documented are valid too.
+            Assert.True(Helper.GetAllProcedureInfo(add.Replace("'a'", """a""").Replace("'b'", """b"""), sourceFile, projectFile).IsCommentValid)
+            Assert.True(Helper.GetAllProcedureInfo("    ''' <summary> Saves </summary>" & vbCrLf & "    ''' <param name='sender'>Button</param>" & vbCrLf &
+                "    ''' <param name='e'>Click</param>" & vbCrLf & "    Private Sub btnSave_Click(ByVal sender As Object, ByVal e As EventArgs)" & vbCrLf, sourceFile, projectFile).IsCommentValid)
             Assert.Contains("""b(Second) = "" + b.ToString", info.VariablesList1)
             ' A param tag missing for a parameter makes the comment invalid.
             Assert.False(Helper.GetAllProcedureInfo(add.Replace("    ''' <param name='b'>Second</param>" & vbCrLf, ""), sourceFile, projectFile).IsCommentValid)
@@ -138,6 +145,10 @@ Public Class DevEnvTests
                 "    Friend Shared btnOk As String = ""Okay""" & vbCrLf &
                 "    Friend Shared lblName As String = ""Name of the customer that the form shows""" & vbCrLf &
                 "    Friend Shared btnCancel As String = ""Cancel""" & vbCrLf & "End Class" & vbCrLf, File.ReadAllText(strings))
+            ' A Module keeps its End Module; the "end Module" inside "Friend Module" is no End line.
+            File.WriteAllText(strings, "Friend Module HelpText" & vbCrLf & "End Module" & vbCrLf)
+            Assert.True(Helper.WriteToStrings(strings, "^.*\sbtnOk\s.*\n", "btnOk", "Ok"))
+            Assert.Equal("Friend Module HelpText" & vbCrLf & "    Friend Shared btnOk As String = ""Ok""" & vbCrLf & "End Module" & vbCrLf, File.ReadAllText(strings))
 
             Dim formFile As String = Path.Combine(folder, "Form1.vb")
             Dim form As String = "    Private Sub PrepareHelp()" & vbCrLf & "        btnOk.Text = ""Ok""" & vbCrLf & "    End Sub 'prepareHelp" & vbCrLf &

@@ -9,9 +9,14 @@ Public Class WmiDataTests
         Dim osName As String = File.ReadAllLines("/etc/os-release").First(Function(l) l.StartsWith("PRETTY_NAME=")).Split("="c)(1).Trim(""""c)
         Assert.Equal(osName, WMI.GetOs())
 
+        Environment.SetEnvironmentVariable("USERDOMAIN", Environment.MachineName)
+        Environment.SetEnvironmentVariable("USERNAME", Environment.UserName)
         Dim info As WMI.wmiInfo = New WMI().GetWmiInfo()
+        Environment.SetEnvironmentVariable("USERDOMAIN", Nothing)
+        Environment.SetEnvironmentVariable("USERNAME", Nothing)
         Assert.Equal(File.ReadAllText("/proc/sys/kernel/osrelease").Trim(), info.Version)
         Assert.Equal(If(Environment.Is64BitOperatingSystem, "64-bit", "32-bit"), info.xBits)
+        Assert.Equal(Environment.MachineName & "\" & Environment.UserName, info.UserAccountCaption)
 
         Assert.EndsWith(" Кб.", WMI.GetPeakWorkingSetSize(Process.GetCurrentProcess().ProcessName))
         Assert.Equal("", WMI.GetPeakWorkingSetSize("no-such-process-here"))
@@ -40,7 +45,10 @@ Public Class WmiDataTests
         Assert.Contains("bad input data", errorString)
         Assert.Null(data.CreateMyDataSet("SELECT * FROM Missing", "People", errorString))
         Assert.Contains("Missing", errorString)
-        Assert.StartsWith("Error in CreateMySqlCommand", data.CreateMySqlCommand("DROP TABLE Missing", New SqlClient.SqlConnection(DataAccess.OCH_CONNECTION_STRING)))
+        ' A failed statement closes the connection, so the next call on it can open it again.
+        Dim connection As New SqlClient.SqlConnection(DataAccess.OCH_CONNECTION_STRING)
+        Assert.StartsWith("Error in CreateMySqlCommand", data.CreateMySqlCommand("DROP TABLE Missing", connection))
+        Assert.Equal("", data.CreateMySqlCommand("DROP TABLE Person", connection))
         File.Delete(dbFile)
     End Sub
 End Class

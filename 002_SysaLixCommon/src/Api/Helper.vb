@@ -156,9 +156,10 @@ Namespace Api
           Try
             errCode = GetFileSecurityW(StrPtr(sourceFile), Info, bytes(0), bytesNeeded, bytesNeeded)
 
-            If errCode <> 0 Then
+            If errCode = 0 Then
               Throw New Win32Exception(Marshal.GetLastWin32Error())
             End If
+            Return SetFileSecurityW(StrPtr(destFile), Info, bytes(0)) <> 0
           Catch ex As Exception
             Throw New Exception()
           End Try

@@ -149,7 +149,7 @@ Namespace DevEnv
     ''' <summary> Используется для поиска enumeration </summary>
     Public Const Enums As String = "\s(Public|Private|Protected|Friend|Protected\sFriend)\s\w*Enum.*$"
     ''' <summary> Используется для вычленения параметров из комментария параметров </summary>
-    Public Const Params As String = "'.*?='(.*?)'>(.*?)</param>"
+    Public Const Params As String = "'.*?=[""'](.*?)[""']>(.*?)</param>"
     ''' <summary> Используется для поиска описания процедуры до слова Function или Sub </summary>
     Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|)\).As\s.*?[^_]\r|Sub\s.*?\))"
 
@@ -263,12 +263,10 @@ Namespace DevEnv
               testMethod.methodName = procName
 
               'drop comments before current methodTest
-              If i = 0 Then
-                ' The first match begins at the first <summary> of the whole input, which can lie
-                ' before the procedure's own block. Only the text from its last <summary> line
-                ' onward is kept, so the test gets the procedure's own description.
-                arrListOfProcedures(i) = GetLastSubstring(arrListOfProcedures(i), "<summary>", vbCrLf)
-              End If
+              ' A match begins at the first <summary> after the previous match, which can belong to
+              ' a member above the procedure. Only the text from its last <summary> line onward is
+              ' kept, so the test gets the procedure's own description.
+              arrListOfProcedures(i) = GetLastSubstring(arrListOfProcedures(i), "<summary>", vbCrLf)
               'строим тесты для  текущей процедуры
               testMethod.methodTest = CreateProcedureTest(arrListOfProcedures(i))
 
@@ -837,7 +835,7 @@ Namespace DevEnv
           'Summary из выделенного текста
           procInfo.Summary = .GetOneMatchByNumber(Summary, RegexExp.FindReplace.numberMatch.First, RegexExp.FindReplace.regexExpOptions.CMSWC)
           procInfo.Summary = procInfo.Summary.Replace("<summary>", "")
-          procInfo.Summary = procInfo.Summary.Replace("</summary>", "")
+          procInfo.Summary = procInfo.Summary.Replace("</summary>", "").Replace("'''", "")
           procInfo.Summary = procInfo.Summary.Trim
           Dim summaryLines() As String = procInfo.Summary.Split(CType(vbCr, Char)) 'только первая строка summary
           procInfo.SummaryFirstLine = summaryLines(0)
@@ -924,9 +922,9 @@ Namespace DevEnv
                 Exit While
               End If
 
+              arrVariables.Add(groups(0))
               'Если параметр (param) sender или e, то не вставляю его как тестируемый параметр
               If groups(0) <> "sender" And groups(0) <> "e" Then
-                arrVariables.Add(groups(0))
                 ' Worked example: name input and description Source text give "input(Source text)
                 ' = " + input.ToString + vbcrlf + _, the same shape as the data lines in this
                 ' file's Catch messages.
@@ -1057,17 +1055,17 @@ Namespace DevEnv
 
       With New RegexExp.FindReplace(IO.FilesAndDir.FileToString(fileName, "", ""))
 
-        ' When no line matches regex, a new member is inserted in place of the End Module or End
-        ' Class line.
+        ' When no line matches regex, a new member is inserted before the End Module or End Class
+        ' line.
         If .GetOneMatch(regex, False, RegexExp.FindReplace.regexExpOptions.CMWC) = "" Then
 
           'set empty text
 
           If controlText Is Nothing Then
             'граф. элемент также выполняет роль разделителяв текстовом файле для классификатора строковых ресурсов
-            retVarString = .Replace("End\s(Module|Class).*", "    Friend Shared " & controlName & " As String = 'графическая кнопка или контрол без свойства Text" & vbCrLf & "End Class", False, RegexExp.FindReplace.regexExpOptions.CMWC)
+            retVarString = .Replace("\bEnd\s(Module|Class)\b.*", "    Friend Shared " & controlName & " As String = 'графическая кнопка или контрол без свойства Text" & vbCrLf & "$0", False, RegexExp.FindReplace.regexExpOptions.CMWC)
           Else
-            retVarString = .Replace("End\s(Module|Class).*", "    Friend Shared " & controlName & " As String = """ & controlText & """" & vbCrLf & "End Class", False, RegexExp.FindReplace.regexExpOptions.CMWC)
+            retVarString = .Replace("\bEnd\s(Module|Class)\b.*", "    Friend Shared " & controlName & " As String = """ & controlText & """" & vbCrLf & "$0", False, RegexExp.FindReplace.regexExpOptions.CMWC)
           End If
           If retVarString = "" Then
             MsgBox("Ошибка при замене End\sModule.* на     Friend Shared " & controlName & " As String = """ & controlText & """" & vbCrLf & "End Class", MsgBoxStyle.Critical)

@@ -101,6 +101,7 @@ Public Class DataAccess
 
             Return ""
         Catch ex As Exception
+            connectionString.Close()
             Return "Error in CreateMySqlCommand" & Chr(13) & Chr(10) & _
                                 "details :" & Chr(13) & Chr(10) & _
                                 "sqlQuery = " & sqlQuery.ToString() & Chr(13) & Chr(10) & _
