@@ -30,7 +30,7 @@ Public Class ManagementObjectSearcher
          Case "root\cimv2:win32_operatingsystem"
             Dim caption As String = FindValue("/etc/os-release", "PRETTY_NAME=")
             If caption IsNot Nothing Then caption = caption.Trim(""""c, "'"c)
-            Add(list, className, 1, "Name", caption, "Caption", caption, "Version", Read("/proc/sys/kernel/osrelease"),
+            Add(list, className, 0, "Caption", caption, "Version", Read("/proc/sys/kernel/osrelease"),
                 "CSDVersion", Nothing, "OSArchitecture", If(Environment.Is64BitOperatingSystem, "64-bit", "32-bit"))
 
          Case "root\cimv2:win32_networkadapter"
@@ -46,14 +46,13 @@ Public Class ManagementObjectSearcher
                   pnp &= Path.GetFileName(dir)
                End If
                Dim mac As String = Read(dir & "/address")
-               Add(list, className, 1, "DeviceID", Read(dir & "/ifindex"), "PNPDeviceID", pnp,
+               Add(list, className, 0, "PNPDeviceID", pnp,
                    "MACAddress", If(mac Is Nothing, Nothing, mac.ToUpperInvariant()))
             Next
 
          Case "root\cimv2:win32_useraccount"
             For Each f As String() In Fields("/etc/passwd")
-               Add(list, className, 2, "Domain", Environment.MachineName, "Name", f(0),
-                   "Caption", Environment.MachineName & "\" & f(0), "Description", f(4).Split(","c)(0))
+               Add(list, className, 0, "Caption", Environment.MachineName & "\" & f(0), "Description", f(4).Split(","c)(0))
             Next
 
          Case "root\cimv2:win32_accountsid"
@@ -93,14 +92,14 @@ Public Class ManagementObjectSearcher
                For Each part As String In Directory.GetDirectories(dir, name & "*")
                   If Read(part & "/dev") = bootDevice Then boot = True
                Next
-               Add(list, className, 1, "ObjectId", name, "BootFromDisk", boot,
+               Add(list, className, 0, "BootFromDisk", boot,
                    "SerialNumber", If(Read(dir & "/serial"), Read(dir & "/device/serial")))
             Next
 
          Case "root\cimv2:win32_process"
             For Each p As Process In Process.GetProcesses()
                Try
-                  Add(list, className, 1, "Handle", CStr(p.Id), "Name", p.ProcessName, "WorkingSetSize", p.WorkingSet64)
+                  Add(list, className, 0, "Name", p.ProcessName, "WorkingSetSize", p.WorkingSet64)
                Catch ex As InvalidOperationException
                   ' The process ended meanwhile.
                End Try
@@ -113,7 +112,8 @@ Public Class ManagementObjectSearcher
    End Function
 
    ''' <summary>
-   ''' Adds an instance made of name/value pairs; the first keyCount pairs are its key, shown in its path.
+   ''' Adds an instance made of name/value pairs; the first keyCount pairs are its key, shown in its path
+   ''' (only Win32_AccountSID's path is read, so the other classes give none).
    ''' </summary>
    Private Sub Add(ByVal list As List(Of ManagementObject), ByVal className As String, ByVal keyCount As Integer, ByVal ParamArray nameValues() As Object)
       Dim props As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
