@@ -48,12 +48,6 @@ Public Class DevEnvTests
         Return Source.Substring(start, Source.IndexOf(vbCrLf, Source.IndexOf(procedure)) + 2 - start)
     End Function
 
-    Private Shared Function NewFolder() As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "devenv-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Return folder
-    End Function
-
     <Fact>
     Public Sub TestStubsAreMadeForEachDocumentedProcedureAndTheMissingOnesFound()
         ' A documented field above Add must not lend Add its summary.
@@ -103,7 +97,7 @@ Public Class DevEnvTests
         Assert.Contains("''' <param name='a'> Description_missing </param>" & Environment.NewLine & Helper.CommentReturn, skeleton)
         Assert.Contains(Helper.CommentRemarksClass, Helper.GetProcedureComments(lines(4)))
 
-        Dim folder As String = NewFolder()
+        Dim folder As String = LoggingTests.NewDir()
         Try
             Dim sourceFile As String = Path.Combine(folder, "Calculator.vb")
             Dim projectFile As String = Path.Combine(folder, "App.vbproj")
@@ -133,7 +127,7 @@ Public Class DevEnvTests
 
     <Fact>
     Public Sub HelperFilesArePatchedAndTestResultsRead()
-        Dim folder As String = NewFolder()
+        Dim folder As String = LoggingTests.NewDir()
         Try
             Dim strings As String = Path.Combine(folder, "HelpText.vb")
             File.WriteAllText(strings, "Public Class HelpText" & vbCrLf &

@@ -38,8 +38,7 @@ Public Class ImagesTests
         Images.MaxCrop(box, 4.0F, w, h)
         Assert.Equal({"8", "2"}, {w, h})
 
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "images-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
+        Dim folder As String = LoggingTests.NewDir()
         Try
             For Each format As ImageFormat In {ImageFormat.Bmp, ImageFormat.Jpeg, ImageFormat.Tiff, ImageFormat.Gif}
                 Dim file As String = Path.Combine(folder, "saved." & format.ToString())

@@ -121,8 +121,7 @@ Public Class RegexHtmlTests
         Assert.Equal("<1>-<2>", FindReplace.RegexReplacement("1-2", {"(\d)#<$1>#RegexOptions.None", "skipped"}))
         Assert.Equal(3, FindReplace.GetRegexOptionsNumber("IgnoreCase, RegexOptions.Multiline"))
         Assert.Equal(0, FindReplace.GetRegexOptionsNumber(""))
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "regex-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
+        Dim dir As String = LoggingTests.NewDir()
         Try
             Dim textFile As String = Path.Combine(dir, "a.txt")
             File.WriteAllText(textFile, "x1\y")

@@ -8,12 +8,6 @@ Imports Xunit
 
 Public Class ShellTests
 
-    Private Shared Function NewFolder() As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "shell-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Return folder
-    End Function
-
     ' A copy of sleep under a name of its own, so that only this test's processes carry it.
     Private Shared Function SleepCopy(folder As String) As String
         Dim program As String = Path.Combine(folder, "slp" & Guid.NewGuid().ToString("N").Substring(0, 8))
@@ -31,7 +25,7 @@ Public Class ShellTests
 
     <Fact>
     Public Sub ProgramsAreRunAndWaitedForOrEndedAfterTheTimeOut()
-        Dim folder As String = NewFolder()
+        Dim folder As String = LoggingTests.NewDir()
         Dim sleeper As String = SleepCopy(folder)
         Try
             Assert.Equal(3, Utils.RunAppWait("/bin/sh", "-c ""exit 3""", WindowStyle.Normal))
@@ -62,7 +56,7 @@ Public Class ShellTests
 
     <Fact>
     Public Sub ProcessesAreFoundAndKilledByNameAndTitle()
-        Dim folder As String = NewFolder()
+        Dim folder As String = LoggingTests.NewDir()
         Dim sleeper As String = SleepCopy(folder)
         Dim name As String = Path.GetFileName(sleeper)
         Try

@@ -19,12 +19,6 @@ Public Class StringsTests
         End Try
     End Sub
 
-    Private Shared Function NewFolder() As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "strings-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Return dir
-    End Function
-
     <Fact>
     Public Sub PairsReplaceTextInListOrder()
         Dim pairs As String(,) = Strs.GetArrayReplacements("a=b, c=d=e")
@@ -85,7 +79,7 @@ Public Class StringsTests
 
     <Fact>
     Public Sub ComboIsFilledFromAppSettingsKey()
-        Dim dir As String = NewFolder()
+        Dim dir As String = LoggingTests.NewDir()
         Dim config As String = Path.Combine(dir, "app.config")
         File.WriteAllText(config, "<?xml version=""1.0"" encoding=""utf-8""?><configuration><appSettings>" &
                                   "<add key=""colors"" value=""red|green|blue|1"" /></appSettings></configuration>")
@@ -158,7 +152,7 @@ Public Class StringsTests
         Assert.Equal({"00", "FF", "0100", "0100000000"}, {Strs.DecToHex(0), Strs.DecToHex(255), Strs.DecToHex(256), Strs.DecToHex(2 ^ 32)})
         Assert.StartsWith(Date.Now.ToString("yyyy-MM-dd") & "_", Strs.DateYYYYMMDD("-"))
         Assert.Equal({"dir\f", "srv\share\f", ""}, {Strs.GetPathWithoutDrive("C:\dir\f"), Strs.GetPathWithoutDrive("\\srv\share\f"), Strs.GetPathWithoutDrive("dir\f")})
-        Dim dir As String = NewFolder()
+        Dim dir As String = LoggingTests.NewDir()
         Try
             Dim pad As String = Path.Combine(dir, "pad.xml")
             File.WriteAllText(pad, "<XML_DIZ_INFO><Program_Info><Program_Version>1.2.3</Program_Version></Program_Info></XML_DIZ_INFO>")
