@@ -169,6 +169,8 @@ Partial Public Class Downloader
             ' Close down the app
             End
         Catch ex As Exception
+            MessageBox.Show(My.Resources.msgError & System.Reflection.MethodBase.GetCurrentMethod().Name & ": " & _
+                            Environment.NewLine & ex.ToString, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
     End Sub
 

@@ -175,6 +175,12 @@ Public Class WpfColorPicker
             Exit Sub
         End If
 
+        ' The eight characters after the '#' must be hex digits.
+        Dim argb As UInteger
+        If Not UInteger.TryParse(txtColor.Text.Substring(1), System.Globalization.NumberStyles.AllowHexSpecifier, Nothing, argb) Then
+            Exit Sub
+        End If
+
         ColorPicker.SelectedColor = HexToRgb(txtColor.Text.Trim())
 
         Dim b As New SolidColorBrush()

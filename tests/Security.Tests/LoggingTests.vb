@@ -91,7 +91,14 @@ Public Class LoggingTests
             Wrapper.ShowError("", Constants.MessageType.Errors, True, False, False)
             Assert.DoesNotContain(Application.OpenForms.OfType(Of ErrorForm)(), Function(f) f.ClipboardMsg = "")
             Assert.Equal({"App.exe.config"}, Directory.GetFiles(dir).Select(Function(f) Path.GetFileName(f)).ToArray())
+
+            ' With no CyclicLogFileName the cyclic log lies under APPDATA.
+            Environment.SetEnvironmentVariable("APPDATA", dir)
+            Wrapper.appConfigFile = WriteConfig(dir, "CyclicLog", "True", "CyclicMessageTypeLevel", "15", "CyclicLogFileSize", "2000")
+            Wrapper.ShowError("unnamed", Constants.MessageType.Errors, False, False, False)
+            Assert.Contains(" Errors unnamed", File.ReadAllText(Directory.GetFiles(dir, "*_.log", SearchOption.AllDirectories).Single()))
         Finally
+            Environment.SetEnvironmentVariable("APPDATA", Nothing)
             Directory.Delete(dir, True)
         End Try
     End Sub

@@ -49,16 +49,16 @@ Namespace Api
 #Region "Win32 Declarations"
 
     '*** файловая система
-    Private Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As String, ByVal lpszShortPath As String, ByVal cchBuffer As Long) As Integer
+    Private Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As String, ByVal lpszShortPath As String, ByVal cchBuffer As Integer) As Integer
 
     Private Const OWNER_SECURITY_INFORMATION As Integer = &H1
     Private Const GROUP_SECURITY_INFORMATION As Integer = &H2
     Private Const DACL_SECURITY_INFORMATION As Integer = &H4
     Private Const SACL_SECURITY_INFORMATION As Integer = &H8
 
-    Declare Function SetFileSecurityW Lib "advapi32.dll" (ByVal lpFileName As Integer, ByVal SecurityInformation As Integer, ByRef pSecurityDescriptor As Byte) As Integer
+    Declare Unicode Function SetFileSecurityW Lib "advapi32.dll" (ByVal lpFileName As String, ByVal SecurityInformation As Integer, ByRef pSecurityDescriptor As Byte) As Integer
 
-    Declare Function GetFileSecurityW Lib "advapi32.dll" (ByVal lpFileName As Integer, ByVal RequestedInformation As Integer, ByRef pSecurityDescriptor As Byte, ByVal nLength As Integer, ByRef lpnLengthNeeded As Integer) As Integer
+    Declare Unicode Function GetFileSecurityW Lib "advapi32.dll" (ByVal lpFileName As String, ByVal RequestedInformation As Integer, ByRef pSecurityDescriptor As Byte, ByVal nLength As Integer, ByRef lpnLengthNeeded As Integer) As Integer
     Private Declare Function GetVersion Lib "kernel32" () As Integer
 
     '*** Окна
@@ -145,7 +145,7 @@ Namespace Api
                   SecurityInformation.Owner
 
         ' вычисление требуемого пространства
-        If GetFileSecurityW(StrPtr(sourceFile), Info, Nothing, 0, bytesNeeded) = 0 _
+        If GetFileSecurityW(sourceFile, Info, Nothing, 0, bytesNeeded) = 0 _
           And Err.LastDllError = ERROR_INSUFFICIENT_BUFFER Then
           ' ReDim takes the upper bound, so bytesNeeded - 1 gives exactly bytesNeeded bytes; for
           ' example, 120 gives indices 0 to 119.
@@ -154,12 +154,12 @@ Namespace Api
           ' получение буферного пространства безопасности
           Dim errCode As Integer
           Try
-            errCode = GetFileSecurityW(StrPtr(sourceFile), Info, bytes(0), bytesNeeded, bytesNeeded)
+            errCode = GetFileSecurityW(sourceFile, Info, bytes(0), bytesNeeded, bytesNeeded)
 
             If errCode = 0 Then
               Throw New Win32Exception(Marshal.GetLastWin32Error())
             End If
-            Return SetFileSecurityW(StrPtr(destFile), Info, bytes(0)) <> 0
+            Return SetFileSecurityW(destFile, Info, bytes(0)) <> 0
           Catch ex As Exception
             Throw New Exception()
           End Try
@@ -173,12 +173,11 @@ Namespace Api
     End Function
 
     ''' <summary>
-    ''' Pins obj and returns its address as a 32-bit Integer; Nothing gives 0. ToInt32 throws
-    ''' OverflowException when the address does not fit in 32 bits.
+    ''' Pins obj and returns its address; Nothing gives 0.
     ''' </summary>
-    Public Function StrPtr(ByVal obj As Object) As Integer
+    Public Function StrPtr(ByVal obj As Object) As IntPtr
       If obj Is Nothing Then
-        Return 0
+        Return IntPtr.Zero
       End If
 
       Dim handle As GCHandle
@@ -186,7 +185,7 @@ Namespace Api
       Try
         handle = GCHandle.Alloc(obj, GCHandleType.Pinned)
         Dim ptr As IntPtr = handle.AddrOfPinnedObject()
-        Return ptr.ToInt32
+        Return ptr
 
       Catch ex As Exception
         Dim MethodName As String = MethodBase.GetCurrentMethod().Name
@@ -283,6 +282,7 @@ Namespace Api
     ''' </summary>
     Public Function FindWindow(ByVal title As String) As IntPtr
       AddHandler WndH, AddressOf FindWnds
+      HwndWindow = IntPtr.Zero
       caption = title
       GetWindows()
       Dim i As Integer = 0

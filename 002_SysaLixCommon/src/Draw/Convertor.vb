@@ -71,6 +71,7 @@ Public Class Convertor
 
             ' The output is always JPEG, whatever the source format was.
             bmp.Save(stream, JpegEncoder, imageParams)
+            bmp.Dispose()
 
         Else
             source.Save(stream, JpegEncoder, imageParams)
@@ -95,9 +96,8 @@ Public Class Convertor
         ' The image is always re-decoded from JPEG, so the quality loss applies even when no
         ' resize is asked for.
         Dim stream As MemoryStream = ConvertImageToStream(source, quality, resizeWidth, resizeHeight)
+        ' The stream stays open, as the image reads from it for as long as it lives.
         Dim returnImage As System.Drawing.Image = System.Drawing.Image.FromStream(stream)
-
-        stream.Close()
 
         Return returnImage
 

@@ -429,7 +429,7 @@ Public Class FixIt
             cyclicLogName = GetValueFromAppConfig("CyclicLogFileName")
             CyclicLogFileSize = GetValueFromAppConfig("CyclicLogFileSize")
 
-            If cyclicLogName.Length = 0 Then
+            If cyclicLogName Is Nothing OrElse cyclicLogName.Length = 0 Then
                 cyclicLogName = FilesAndDir.GetEnvironmentInfo("APPDATA", "") & "\" & System.IO.Path.GetFileNameWithoutExtension(CurrentDomain.FriendlyName) & "\Logs\" & Helper.Strings.SafeFileName(System.Windows.Forms.Application.ProductName) & "_.log"
             End If
 

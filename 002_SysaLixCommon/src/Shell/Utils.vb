@@ -18,7 +18,7 @@ Public Class Utils
     Dim p As System.Diagnostics.Process
 
     Public Function KillProcess() As Boolean
-        If p IsNot Nothing Then
+        If p IsNot Nothing AndAlso Not p.HasExited Then
             p.Kill()
             Return True
         End If

@@ -69,6 +69,7 @@ Public Class DataAccess
                     "details : sqlString  = " & sqlSring.ToString() & vbCrLf & _
                     "table = " & table.ToString() & vbCrLf & _
                     Common.Logger.FixIt.ErrorDetails(ex)
+                RaiseEvent ConnectionCompleted(False)
                 Return Nothing
             End Try
         End While
