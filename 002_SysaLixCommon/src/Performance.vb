@@ -6,9 +6,10 @@ Public Class Performance
 
         Dim tsTimeEllapt As TimeSpan = Nothing
         ' timeNow keeps only the time of day to whole seconds. The millisecond parts are read
-        ' separately and compared below.
-        Dim timeNow As Date = Now.ToLongTimeString()
-        Dim msNow As Integer = Now.Millisecond
+        ' from the same instant and compared below.
+        Dim dateNow As Date = Now
+        Dim timeNow As Date = dateNow.ToLongTimeString()
+        Dim msNow As Integer = dateNow.Millisecond
 
         Try
             tsTimeEllapt = timeNow.Subtract(timePrevious)
@@ -46,11 +47,14 @@ Public Class Performance
                 strSacond = strSacond - 1
                 ' если секунды на нуле прошла минута и можно от минут одну отнять
                 If strSacond < 0 Then
-                    ' Borrowing from zero seconds wraps to 59 and takes one minute, but only when
-                    ' minutes are shown.
+                    ' Borrowing from zero seconds wraps to 59 and takes one minute, or with zero
+                    ' minutes one hour, leaving 59 minutes.
                     strSacond = 59
                     If strMinute <> "" Then
                         strMinute = (tsTimeEllapt.Minutes - 1) & ":"
+                    ElseIf strHour <> "" Then
+                        strHour = (tsTimeEllapt.Hours - 1) & ":"
+                        strMinute = "59:"
                     End If
                 End If
             End If

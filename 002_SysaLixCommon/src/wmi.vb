@@ -66,7 +66,7 @@ Public Class WMI
                wmi_osi.xBits = prop("OSArchitecture").ToString
             Next prop
          Catch ex As Exception
-            wmi_osi.errors = "WMI.GetWmiInfo(OSArchitecture  - error!) " & ex.Message
+            wmi_osi.errors &= vbCrLf & "WMI.GetWmiInfo(OSArchitecture  - error!) " & ex.Message
          End Try
 
          Dim USERDOMAIN As String = SysaLix.Common.IO.FilesAndDir.GetEnvironmentInfo("USERDOMAIN", "")
@@ -82,7 +82,7 @@ Public Class WMI
                End If
             Next prop
          Catch ex As Exception
-            wmi_osi.errors = "WMI.GetWmiInfo(UserAccount  - error!) " & ex.Message
+            wmi_osi.errors &= vbCrLf & "WMI.GetWmiInfo(UserAccount  - error!) " & ex.Message
          End Try
 
          Dim objCIMService As ManagementObjectSearcher
@@ -104,7 +104,7 @@ Public Class WMI
                Catch ex As Exception
                   Logger.Wrapper.ShowError("VolumeSerialC(wmi.error) " & wmi_osi.errors & vbCrLf & ex.Message, Constants.MessageType.Information, False, False, True)
                   wmi_osi.volumeSerialC = ""
-                  wmi_osi.errors &= "VolumeSerialC(wmi.error) " & wmi_osi.errors
+                  wmi_osi.errors &= vbCrLf & "VolumeSerialC(wmi.error) " & ex.Message
                End Try
             End If
          Next
@@ -125,7 +125,7 @@ Public Class WMI
 
          Catch ex As ManagementException
             wmi_osi.HddSn = ""
-            wmi_osi.errors = "WMI.GetWmiInfo(GetSnHdd  - error!) " & ex.Message
+            wmi_osi.errors &= vbCrLf & "WMI.GetWmiInfo(GetSnHdd  - error!) " & ex.Message
          End Try
 
          GetWmiInfo = wmi_osi

@@ -44,6 +44,7 @@ Public Class Images
             Dim g As Graphics = Graphics.FromImage(b)
             'Observe the XCoord and YCoord parameters
             g.DrawImage(sourceImage.Image, r, XCoord, YCoord, Width, Height, GraphicsUnit.Pixel)
+            g.Dispose()
             Return b
         Catch ex As Exception
             Throw New Exception("Ошибка в Crop ()" & vbNewLine & _
@@ -254,7 +255,9 @@ Public Class Images
                     Dim ThumbNailWidth As Integer = CType(ThumbWidth, Integer)
                     With .Image
                         ImageParams.Param(0) = EncoderThumb
-                        .GetThumbnailImage(ThumbNailWidth, ThumbNailHeight, Nothing, Nothing).Save(sFile, sThumb(Constants.ImageType.Jpeg), ImageParams)
+                        Using thumb As Image = .GetThumbnailImage(ThumbNailWidth, ThumbNailHeight, Nothing, Nothing)
+                            thumb.Save(sFile, sThumb(Constants.ImageType.Jpeg), ImageParams)
+                        End Using
                     End With
                 End With
             Else

@@ -34,7 +34,7 @@ Public Class Picture
                 ' The quality argument matters only on the thumbnail path, which is off here, so
                 ' the default JPEG settings apply.
                 Images.ImageSaveAs(Me.picImage, Me.fileName, "Jpeg", 100, False, "50", "50")
-                MyBase.Dispose()
+                ' Close also disposes the shown form.
                 Me.Close()
             Catch ex As Exception
                 Throw New Exception("Неправильные данные  - " & vbNewLine & _

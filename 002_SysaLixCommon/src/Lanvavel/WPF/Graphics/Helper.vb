@@ -8,7 +8,7 @@ Namespace Global.Lanvavel.WPF.Graphics
 
       ' Copied from Microsoft's MSDN article Types of Image Codecs that Run Under GDI+
       Public Shared Function GetEncoder(ByVal format As ImageFormat) As ImageCodecInfo
-         For Each codec As ImageCodecInfo In ImageCodecInfo.GetImageDecoders()
+         For Each codec As ImageCodecInfo In ImageCodecInfo.GetImageEncoders()
             If codec.FormatID = format.Guid Then
                Return codec
             End If 'End if
