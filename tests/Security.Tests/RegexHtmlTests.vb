@@ -22,12 +22,12 @@ Public Class RegexHtmlTests
 
     <Fact>
     Public Sub LinksAreTakenFromHtmlByType()
-        Const page As String = "<a href=""http://ex.com/p.html"" >x</a> <img src=""img/a.png"" alt=""""> <a href=""#top"" >t</a>" &
+        Const page As String = "<a href=""http://ex.com/p.html"" >x</a> <a href=""https://ex.com/s.html"" >s</a> <img src=""img/a.png"" alt=""""> <a href=""#top"" >t</a>" &
                                "<div style=""background-image: url('bg.gif')""></div>"
         Dim links As Func(Of HtmlHelper.HrefType, String()) =
             Function(type) HtmlHelper.GetRefFromHtml(page, type).Where(Function(s) s <> "").ToArray()
-        Assert.Equal({"http://ex.com/p.html", "top", "img/a.png", "bg.gif"}, links(HtmlHelper.HrefType.All))
-        Assert.Equal({"http://ex.com/p.html"}, links(HtmlHelper.HrefType.External))
+        Assert.Equal({"http://ex.com/p.html", "https://ex.com/s.html", "top", "img/a.png", "bg.gif"}, links(HtmlHelper.HrefType.All))
+        Assert.Equal({"http://ex.com/p.html", "https://ex.com/s.html"}, links(HtmlHelper.HrefType.External))
         Assert.Equal({"top", "img/a.png", "bg.gif"}, links(HtmlHelper.HrefType.Internal))
         Assert.Equal({"#top"}, links(HtmlHelper.HrefType.InternalBookMark))
     End Sub

@@ -258,14 +258,14 @@ Namespace Text
                     ' unfiltered.
                     Select Case typeRef
                         Case HrefType.External
-                            If groups(i).IndexOf("http://") <> -1 OrElse groups(i).IndexOf("ftp://") <> -1 Then
+                            If groups(i).IndexOf("http://") <> -1 OrElse groups(i).IndexOf("https://") <> -1 OrElse groups(i).IndexOf("ftp://") <> -1 Then
 
                             Else
                                 groups(i) = ""
                             End If
 
                         Case HrefType.Internal
-                            If groups(i).IndexOf("http://") >= 0 OrElse groups(i).IndexOf("ftp://") >= 0 Then
+                            If groups(i).IndexOf("http://") >= 0 OrElse groups(i).IndexOf("https://") >= 0 OrElse groups(i).IndexOf("ftp://") >= 0 Then
                                 groups(i) = ""
                             End If
                         Case HrefType.InternalBookMark
