@@ -155,7 +155,7 @@ Namespace RegexExp
 		Public Event ParseStarted()
 
 		''' <summary>
-		''' Occurs when the parsing is successfully done
+		''' Occurs when the parsing is done, or has failed and its error was reported through Wrapper.ShowError
 		''' </summary>
 		Public Event ParseFinished()
 
@@ -244,40 +244,50 @@ Namespace RegexExp
 		' the parsing routine
 		Private Sub DoParse()
 
-			' occurs after the thread begin
-			RaiseEvent ParseStarted()
-			' IgnoreCase is what lets the closing "</A>" in the link and mail patterns match
-			' "</a>", and "<a" or "<img" match upper-case tags.
-			Dim rRegex As New Regex(m_CurrentExpression, RegexOptions.IgnoreCase)
-			Dim Match As Match = rRegex.Match(m_TextToParse)
-			' This one array is reused for every match, so each MatchFound handler gets the same
-			' instance with its values overwritten. A handler that keeps values must copy them
-			' before returning.
-			Dim Items(m_NumberOfGroups) As String
-			Dim I As Integer
-			' loops into the matches
-			While Match.Success
-				' Abort is checked once per match, so a running parse stops only between matches.
-				' ParseFinished is still raised afterwards.
-				If m_Abort Then Exit While
-				m_NumberFound += 1
+			Try
+				' occurs after the thread begin
+				RaiseEvent ParseStarted()
+				' IgnoreCase is what lets the closing "</A>" in the link and mail patterns match
+				' "</a>", and "<a" or "<img" match upper-case tags.
+				Dim rRegex As New Regex(m_CurrentExpression, RegexOptions.IgnoreCase)
+				Dim Match As Match = rRegex.Match(m_TextToParse)
+				' This one array is reused for every match, so each MatchFound handler gets the same
+				' instance with its values overwritten. A handler that keeps values must copy them
+				' before returning.
+				Dim Items(m_NumberOfGroups) As String
+				Dim I As Integer
+				' loops into the matches
+				While Match.Success
+					' Abort is checked once per match, so a running parse stops only between matches.
+					' ParseFinished is still raised afterwards.
+					If m_Abort Then Exit While
+					m_NumberFound += 1
 
-				' get each groups
-				For I = 0 To m_NumberOfGroups
-					Items(I) = Match.Groups(I).ToString
-				Next
+					' get each groups
+					For I = 0 To m_NumberOfGroups
+						Items(I) = Match.Groups(I).ToString
+					Next
 
-				' The Parse events are raised on the worker thread, not the caller's thread.
-				' Handlers that touch UI controls must marshal back to the UI thread themselves.
-				RaiseEvent MatchFound(Items)
+					' The Parse events are raised on the worker thread, not the caller's thread.
+					' Handlers that touch UI controls must marshal back to the UI thread themselves.
+					RaiseEvent MatchFound(Items)
 
-				Match = Match.NextMatch
-			End While
-			' occurs if no error occured
-			RaiseEvent ParseFinished()
+					Match = Match.NextMatch
+				End While
+			Catch ex As Exception
+				' An invalid pattern or a missing text is reported here, since an exception left
+				' on this worker thread would end the process; ParseFinished still follows.
+				Logger.Wrapper.ShowError("Ошибка в FindReplace.DoParse (Разбор текста по образцу)" & vbNewLine & _
+										 "данные в момент ошибки" & vbNewLine & _
+										 "m_CurrentExpression(Образец - регулярное выражение) = " & m_CurrentExpression & vbNewLine & vbNewLine & _
+										 ErrorDetails(ex), Constants.MessageType.Errors, False, False, False)
+			End Try
 			' After this, TextToParse no longer holds the parsed text. It must be set again before
-			' another parse or any Replace or Get call on this instance.
-			m_TextToParse = CType(1, String) 'clear the text (free memory)
+			' another parse or any Replace or Get call on this instance; a ParseFinished handler
+			' may set it and start one.
+			m_TextToParse = Nothing 'clear the text (free memory)
+			' occurs when the parse ends, after an error too
+			RaiseEvent ParseFinished()
 
 		End Sub
 
