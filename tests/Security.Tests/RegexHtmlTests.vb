@@ -125,6 +125,9 @@ Public Class RegexHtmlTests
         Assert.Equal("a1b22", finder.Replace2("A", "x", FindReplace.regexExpOptions.WC))
         Assert.Equal("a[1]b[22]", finder.ReplaceMatchItSelf("\d+", "[></\str/\regex/\><]"))
         Assert.Equal("a[1]b[22]", finder.ReplaceMatchItSelf("z", "[></\str/\regex/\><]"))
+        Dim failed As Boolean
+        finder.ReplaceMatchItSelf("(", "x", failed)
+        Assert.True(failed)
         Assert.Equal("aXbX", finder.RegexsStringReplacement("a1b2", {"#comment#67#Y", "\d#67#X"}))
         Assert.Equal("ab", finder.RegexsStringReplacement("ab", {"\d#67#X"}))
         Assert.Equal("<1>-<2>", FindReplace.RegexReplacement("1-2", {"(\d)#<$1>#RegexOptions.None", "skipped"}))

@@ -421,8 +421,9 @@ Namespace RegexExp
 				bError = False
 				Return m_TextToParse
 			Catch ex As Exception
-				' On failure the error description is returned in place of the text, and nothing
-				' is thrown.
+				' On failure bError is set True and the error description is returned in place of
+				' the text, and nothing is thrown.
+				bError = True
 				Return "Ошибка в Function ReplaceMatchItSelf" & vbNewLine & _
 						   "Данные в момент возникновения ошибки" & vbNewLine & _
 						   "regexExp(Образец - регулярное выражение) = " & regexExp.ToString & vbNewLine & _
