@@ -136,9 +136,12 @@ Public Class RegexHtmlTests
         Dim dir As String = LoggingTests.NewDir()
         Try
             Dim textFile As String = Path.Combine(dir, "a.txt")
+            Dim otherFile As String = Path.Combine(dir, "b.txt")
             File.WriteAllText(textFile, "x1\y")
-            Assert.True(finder.RegexFolderReplacement({textFile}, {"\d#67#N\r\n"}))
+            File.WriteAllText(otherFile, "z2")
+            Assert.True(finder.RegexFolderReplacement({textFile, otherFile}, {"\d#67#N\r\n"}))
             Assert.Equal("xN" & vbCrLf & "\y" & vbCrLf, File.ReadAllText(textFile))
+            Assert.Equal("zN" & vbCrLf, File.ReadAllText(otherFile))
             Assert.False(finder.RegexFolderReplacement({textFile}, {"\d#67#N"}))
         Finally
             Directory.Delete(dir, True)

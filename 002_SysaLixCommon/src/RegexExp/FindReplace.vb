@@ -712,7 +712,7 @@ Namespace RegexExp
         ''' <summary>
         ''' Получаю массив файлов, делаю в них замены согласно REGEX.
         ''' </summary>
-        ''' <param name="fileList">Список файлов >=1, m=первый файл - для сохранения окончательного результата</param>
+        ''' <param name="fileList">Список файлов >=1, каждый файл сохраняется со своими заменами</param>
         ''' <param name="expressions">Массив пар Regex#regexOption#замена</param>
         ''' <param name="separator">Разделитель значений в выражении expression</param>
         Public Function RegexFolderReplacement(ByVal fileList() As String, ByVal expressions() As String, Optional ByVal separator As String = "#") As Boolean
@@ -723,6 +723,7 @@ Namespace RegexExp
                 For i = 0s To CType(fileList.GetUpperBound(0s), Short)
                     Dim str As String = fileList(i)
                     s = FilesAndDir.FileToString(str, "", "")
+                    Dim fileReplaced As Boolean = False
                     For j = 0s To CType(expressions.GetUpperBound(0s), Short)
                         Dim ar() As String = CType(expressions(j).Split(CChar(separator)), String())
                         Me.TextToParse = s
@@ -743,16 +744,17 @@ Namespace RegexExp
                             ' on the output of the one before.
                             If tmp.Length > 0 Then
                                 s = tmp
+                                fileReplaced = True
                                 BReplaced = True
                             End If
                         End If
                     Next j
-                Next i
-                ' The file is written once, at the end, and only if at least one rule changed the
-                ' text.
-                If BReplaced Then
+                    ' Each file is written once, after all rules, and only if at least one rule
+                    ' changed its text.
                     'записываем файл один раз
-                    FilesAndDir.WriteFile(fileList(0s), s, "")
+                    If fileReplaced Then FilesAndDir.WriteFile(str, s, "")
+                Next i
+                If BReplaced Then
                     Return True
                 Else
                     Return False
