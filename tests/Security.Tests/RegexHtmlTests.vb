@@ -22,12 +22,12 @@ Public Class RegexHtmlTests
 
     <Fact>
     Public Sub LinksAreTakenFromHtmlByType()
-        Const page As String = "<a href=""http://ex.com/p.html"" >x</a> <img src=""img/a.png"" alt=""""> <a href=""#top"" >t</a>" &
+        Const page As String = "<a href=""http://ex.com/p.html"" >x</a> <a href=""https://ex.com/s.html"" >s</a> <img src=""img/a.png"" alt=""""> <a href=""#top"" >t</a>" &
                                "<div style=""background-image: url('bg.gif')""></div>"
         Dim links As Func(Of HtmlHelper.HrefType, String()) =
             Function(type) HtmlHelper.GetRefFromHtml(page, type).Where(Function(s) s <> "").ToArray()
-        Assert.Equal({"http://ex.com/p.html", "top", "img/a.png", "bg.gif"}, links(HtmlHelper.HrefType.All))
-        Assert.Equal({"http://ex.com/p.html"}, links(HtmlHelper.HrefType.External))
+        Assert.Equal({"http://ex.com/p.html", "https://ex.com/s.html", "top", "img/a.png", "bg.gif"}, links(HtmlHelper.HrefType.All))
+        Assert.Equal({"http://ex.com/p.html", "https://ex.com/s.html"}, links(HtmlHelper.HrefType.External))
         Assert.Equal({"top", "img/a.png", "bg.gif"}, links(HtmlHelper.HrefType.Internal))
         Assert.Equal({"#top"}, links(HtmlHelper.HrefType.InternalBookMark))
     End Sub
@@ -81,6 +81,15 @@ Public Class RegexHtmlTests
         Assert.Equal({"me@ex|me|ex"}, Parse(page, Sub(f) f.ParseCustom("(\w+)@(\w+)", 3)))
         Assert.Equal(5, Parse(page, Sub(f) f.ParseHTML()).Length)
         Assert.Equal({"<A HREF=""a.html"">|"}, Parse(page, Sub(f) f.ParseHTML(), True))
+        ' A bad pattern or a missing text ends the parse; the text is cleared once it is done.
+        Assert.Empty(Parse(page, Sub(f) f.ParseCustom("(", 1)))
+        Assert.Empty(Parse(Nothing, Sub(f) f.ParseHTML()))
+        Dim parsed As FindReplace = Nothing
+        Parse(page, Sub(f)
+                        parsed = f
+                        f.ParseImages()
+                    End Sub)
+        Assert.Null(parsed.TextToParse)
     End Sub
 
     <Fact>
@@ -116,6 +125,9 @@ Public Class RegexHtmlTests
         Assert.Equal("a1b22", finder.Replace2("A", "x", FindReplace.regexExpOptions.WC))
         Assert.Equal("a[1]b[22]", finder.ReplaceMatchItSelf("\d+", "[></\str/\regex/\><]"))
         Assert.Equal("a[1]b[22]", finder.ReplaceMatchItSelf("z", "[></\str/\regex/\><]"))
+        Dim failed As Boolean
+        finder.ReplaceMatchItSelf("(", "x", failed)
+        Assert.True(failed)
         Assert.Equal("aXbX", finder.RegexsStringReplacement("a1b2", {"#comment#67#Y", "\d#67#X"}))
         Assert.Equal("ab", finder.RegexsStringReplacement("ab", {"\d#67#X"}))
         Assert.Equal("<1>-<2>", FindReplace.RegexReplacement("1-2", {"(\d)#<$1>#RegexOptions.None", "skipped"}))
@@ -124,9 +136,12 @@ Public Class RegexHtmlTests
         Dim dir As String = LoggingTests.NewDir()
         Try
             Dim textFile As String = Path.Combine(dir, "a.txt")
+            Dim otherFile As String = Path.Combine(dir, "b.txt")
             File.WriteAllText(textFile, "x1\y")
-            Assert.True(finder.RegexFolderReplacement({textFile}, {"\d#67#N\r\n"}))
+            File.WriteAllText(otherFile, "z2")
+            Assert.True(finder.RegexFolderReplacement({textFile, otherFile}, {"\d#67#N\r\n"}))
             Assert.Equal("xN" & vbCrLf & "\y" & vbCrLf, File.ReadAllText(textFile))
+            Assert.Equal("zN" & vbCrLf, File.ReadAllText(otherFile))
             Assert.False(finder.RegexFolderReplacement({textFile}, {"\d#67#N"}))
         Finally
             Directory.Delete(dir, True)
