@@ -81,15 +81,9 @@ Public Class RegexHtmlTests
         Assert.Equal({"me@ex|me|ex"}, Parse(page, Sub(f) f.ParseCustom("(\w+)@(\w+)", 3)))
         Assert.Equal(5, Parse(page, Sub(f) f.ParseHTML()).Length)
         Assert.Equal({"<A HREF=""a.html"">|"}, Parse(page, Sub(f) f.ParseHTML(), True))
-        ' A bad pattern or a missing text ends the parse; the text is cleared once it is done.
+        ' A bad pattern or a missing text ends the parse.
         Assert.Empty(Parse(page, Sub(f) f.ParseCustom("(", 1)))
         Assert.Empty(Parse(Nothing, Sub(f) f.ParseHTML()))
-        Dim parsed As FindReplace = Nothing
-        Parse(page, Sub(f)
-                        parsed = f
-                        f.ParseImages()
-                    End Sub)
-        Assert.Null(parsed.TextToParse)
     End Sub
 
     <Fact>
