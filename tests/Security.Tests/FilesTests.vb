@@ -54,6 +54,9 @@ Public Class FilesTests
         Assert.Equal("Default", enc)
         Assert.Equal("", err)
         Assert.False(File.Exists(utf8 & ".u.bak"))
+        ' A name too long to take a suffix leaves no room for a copy beside the file.
+        Assert.Equal(Cyrillic, FilesAndDir.FileToString(MakeFile(New String("n"c, 250) & ".txt", Cyrillic), err, enc))
+        Assert.Equal("", err)
         Assert.Equal(Cyrillic, FilesAndDir.FileToString(cp1251, Win1251))
         Assert.Equal(Cyrillic, FilesAndDir.FileToStringBuilder(utf8, Encoding.UTF8).ToString())
         Assert.Equal({"Привет, мир", "строка 2"}, FilesAndDir.FileToArray(utf8, , FilesAndDir.Codes.UTF8))
@@ -84,6 +87,14 @@ Public Class FilesTests
         Assert.Equal("a;b;", FilesAndDir.ArrayToFile(p, {"a", "b"}, ";"))
         Assert.True(FilesAndDir.AppendToFile(p, "c"))
         Assert.Equal("a;b;" & vbCrLf & "c", File.ReadAllText(p))
+        ' A file that cannot be read keeps its text and is not rewritten with the appended text alone.
+        Dim held As String = MakeFile("held.txt", "old")
+        Using h As New FileStream(held, FileMode.Open, FileAccess.Read, FileShare.Write)
+            Assert.Throws(Of Exception)(Sub() FilesAndDir.AppendTextToFile1(held, "new"))
+        End Using
+        Assert.Equal("old", File.ReadAllText(held))
+        FilesAndDir.AppendTextToFile1(held, "new")
+        Assert.Equal("oldnew" & vbCrLf, File.ReadAllText(held))
         Dim writer As New Streams
         writer.StringBuilderToFile(New StringBuilder("Привет"), p, Encode.ANSI, CodePage.CYRILLIC_WINDOWS)
         Assert.Equal(Win1251.GetBytes("Привет"), File.ReadAllBytes(p))
@@ -135,6 +146,14 @@ Public Class FilesTests
         Assert.Equal({"a.txt", "b.txt", "c.txt"}, Names(Directory.GetFiles(Path.Combine(dir, "tree"), "*", SearchOption.AllDirectories)))
         FilesAndDir.CopyDirRecurse(src, Path.Combine(dir, "whole"))
         Assert.Equal({"a.txt", "b.txt", "c.txt", "notes", "skip.log"}, Names(Directory.GetFiles(Path.Combine(dir, "whole"), "*", SearchOption.AllDirectories)))
+        ' isOverWrite False copies only the files the destination lacks, in the subfolders too.
+        File.WriteAllText(Path.Combine(dir, "whole", "a.txt"), "kept")
+        File.WriteAllText(Path.Combine(dir, "whole", "sub", "b.txt"), "kept")
+        File.Delete(Path.Combine(dir, "whole", "v1.0", "c.txt"))
+        FilesAndDir.CopyDirRecurse(src, Path.Combine(dir, "whole"), "*", False)
+        Assert.Equal("kept", File.ReadAllText(Path.Combine(dir, "whole", "a.txt")))
+        Assert.Equal("kept", File.ReadAllText(Path.Combine(dir, "whole", "sub", "b.txt")))
+        Assert.Equal("C", File.ReadAllText(Path.Combine(dir, "whole", "v1.0", "c.txt")))
         Dim folders As String = Path.Combine(dir, "folders")
         Directory.CreateDirectory(folders)
         FilesAndDir.CopyFolders(0, New DirectoryInfo(src).GetFileSystemInfos(), folders & "\")

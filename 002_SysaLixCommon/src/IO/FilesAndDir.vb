@@ -149,7 +149,7 @@ Namespace IO
         ''' <param name="destinationPath">Папка куда надо скопировать</param>
         ''' <param name="filter">не обязательный параметр, если он не задан берем все файлы или введеный</param>
         ''' <param name="isOverWrite">не обязательный параметр, если не задан - файлы перезаписываем если
-        ''' true - то тольуо новые файлые</param>
+        ''' false - то только новые файлы</param>
         ''' <remarks></remarks>
         Public Shared Sub CopyDirRecurse(ByVal sourcePath As String, ByVal destinationPath As String, Optional ByVal filter As String = "*", Optional ByVal isOverWrite As Boolean = True)
             ' A missing source folder makes the method do nothing and raise nothing.
@@ -167,14 +167,14 @@ Namespace IO
                         ' it succeeds.
                         If TypeOf fsInfo Is FileInfo Then
                             'файл
-                            If AcceptFile(fsInfo.FullName, filter, True) Then
+                            If AcceptFile(fsInfo.FullName, filter, True) AndAlso (isOverWrite OrElse Not File.Exists(destinationPath & fsInfo.Name)) Then
                                 ' Make the file
                                 CopyFile(fsInfo.FullName, destinationPath & fsInfo.Name, True)
                             End If
                         Else ''ПАПКА 
                             ' Folders are created even when none of their files pass the filter.
                             Directory.CreateDirectory(destinationPath & fsInfo.Name) 'successfully creates the directory with correct permissions
-                            CopyDirRecurse(fsInfo.FullName, destinationPath & fsInfo.Name, filter)
+                            CopyDirRecurse(fsInfo.FullName, destinationPath & fsInfo.Name, filter, isOverWrite)
                         End If
                     Next
                 Catch ex As Exception
@@ -510,10 +510,12 @@ Namespace IO
                     Return File.ReadAllText(fileName, System.Text.Encoding.Default)
                 Else
                     'Represented standard file
-                    Call WriteFile(fileName & ".u.bak", File.ReadAllText(fileName, System.Text.Encoding.UTF8), System.Text.Encoding.UTF8, False)   'Удален перезапись всхего обьема
-                    Dim repStrLen As Integer = (File.ReadAllText(fileName & ".u.bak", System.Text.Encoding.UTF8).Length - 1)
-                    Dim repFileLen As Integer = (File.ReadAllBytes(fileName & ".u.bak").Length - 1)
-                    Call FileDelete(fileName & ".u.bak")
+                    ' The copy goes to the temp folder, so the file's own folder need not be writable.
+                    Dim copyName As String = Path.GetTempFileName()
+                    Call WriteFile(copyName, File.ReadAllText(fileName, System.Text.Encoding.UTF8), System.Text.Encoding.UTF8, False)   'Удален перезапись всхего обьема
+                    Dim repStrLen As Integer = (File.ReadAllText(copyName, System.Text.Encoding.UTF8).Length - 1)
+                    Dim repFileLen As Integer = (File.ReadAllBytes(copyName).Length - 1)
+                    Call FileDelete(copyName)
                     ' UTF-8 is accepted when the copy has as many characters as the original and
                     ' its byte length is equal, or exactly 3 longer for the added preamble.
                     ' Worked: a UTF-8 file without preamble holding 4 ASCII letters and 2 two-byte
@@ -987,8 +989,10 @@ Namespace IO
                     End If
                 Next
                 'We should really have a file locking mechanism
-                temp = FilesAndDir.FileToString(fileName, errorBuffer)
                 errorBuffer = ""
+                temp = FilesAndDir.FileToString(fileName, errorBuffer)
+                ' A file that cannot be read is left as it is rather than rewritten with the appended text alone.
+                If errorBuffer <> "" Then Throw New Exception(errorBuffer)
                 FilesAndDir.WriteFile(fileName, temp + textToAppend, errorBuffer)
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.AppendTextToFile (добавляем текст к файлу)" & vbCrLf & _
@@ -1025,13 +1029,15 @@ Namespace IO
                 ' ReadWrite access with the default FileShare.Read keeps other writers out while
                 ' the copy is made.
                 asciiFileStream = New FileStream(sourceFileName, FileMode.Open, FileAccess.ReadWrite)
-                Call WriteStreamToFile(asciiFileStream, destinationFileName)
+                ' A failed copy returns its error text; the source then stays where it is.
+                If WriteStreamToFile(asciiFileStream, destinationFileName) <> "" Then Return False
                 ' The source must be closed before FileDelete can remove it.
                 asciiFileStream.Close()
                 ' If the source cannot be deleted, the copy is removed again so the file exists in
                 ' one place only.
                 If Not FileDelete(sourceFileName) Then
                     FileDelete(destinationFileName)
+                    Return False
                 End If
                 Return True
             Catch
