@@ -1,5 +1,6 @@
 Imports System.Collections.Concurrent
 Imports System.IO
+Imports System.Reflection
 Imports System.Text
 Imports SysaLix.Common
 Imports SysaLix.Common.Coding
@@ -85,6 +86,20 @@ Public Class EncodingSortWatchTests
         Finally
             watcher.StopWatcher()
         End Try
+        ' A handler that fails on a rename or an error is told the error, and nothing is thrown back
+        ' onto the watcher's thread.
+        Dim failing As New Watcher
+        Dim told As New List(Of String)
+        AddHandler failing.FolderFileChanged, Sub(m)
+                                                  told.Add(m)
+                                                  If told.Count Mod 2 = 1 Then Throw New InvalidOperationException("handler")
+                                              End Sub
+        GetType(Watcher).GetMethod("FileRenamed", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(failing, {failing, New RenamedEventArgs(WatcherChangeTypes.Renamed, dir, "b.txt", "a.txt")})
+        GetType(Watcher).GetMethod("FileError", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(failing, {failing, New ErrorEventArgs(New IOException("lost"))})
+        Assert.Equal(4, told.Count)
+        Assert.StartsWith("Renamed: |" & Path.Combine(dir, "b.txt") & "//OldName=a.txt|", told(0))
+        Assert.Contains("handler", told(1))
+        Assert.StartsWith("lost|", told(2))
     End Sub
 
     <Fact>

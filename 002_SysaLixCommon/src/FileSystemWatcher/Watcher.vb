@@ -137,8 +137,8 @@ Public Class Watcher
             If s.Length = 0 Then
                 Return False
             End If
-            'пишем в файл
-            WriteStreamToFile(s, destinationFileName)
+            'пишем в файл; при ошибке копирования источник не трогаем
+            If WriteStreamToFile(s, destinationFileName) <> "" Then Return False
             ' перед закрытием файла очищаем его
             s.SetLength(0)
             'закрываем файл
@@ -239,8 +239,6 @@ Public Class Watcher
         Catch ex As Exception
             'CallBack
             RaiseEvent FolderFileChanged(Logger.FixIt.ErrorDetails(ex))
-            ' After reporting, the exception is rethrown on the watcher's event thread.
-            Throw New Exception(Logger.FixIt.ErrorDetails(ex))
         End Try
 
     End Sub
@@ -259,7 +257,6 @@ Public Class Watcher
         Catch ex As Exception
             'CallBack
             RaiseEvent FolderFileChanged(Logger.FixIt.ErrorDetails(ex))
-            Throw New Exception(Logger.FixIt.ErrorDetails(ex))
         End Try
     End Sub
 
