@@ -55,6 +55,7 @@ Namespace IO
                             SysaLix.Common.Logger.FixIt.ErrorDetails(ex))
 
       Finally
+        If _reader IsNot Nothing Then _reader.Close()
         _reader = Nothing
       End Try
 
@@ -84,6 +85,7 @@ Namespace IO
                            SysaLix.Common.Logger.FixIt.ErrorDetails(ex))
 
       Finally
+        If _reader IsNot Nothing Then _reader.Close()
         _reader = Nothing
       End Try
 
