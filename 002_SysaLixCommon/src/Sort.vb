@@ -13,8 +13,8 @@ Public Class Sort
             Dim i As Short
             Dim j As Short
             For i = 0 To list.GetUpperBound(0)
-                For j = 0 To arrList.GetUpperBound(0)
-                    If arrList(j).IndexOf(list(i) + separator) >= 0 Then
+                For j = i To arrList.GetUpperBound(0)
+                    If arrList(j).IndexOf(list(i) + separator) = 0 Then
                         cHange = arrList(i)
                         arrList(i) = arrList(j)
                         arrList(j) = cHange

@@ -66,6 +66,13 @@ Public Class EncodingSortWatchTests
         Dim rows As String() = {"b|2", "c|3", "a|1"}
         Assert.True(Sort.SortByList(rows, {"a", "b", "c"}))
         Assert.Equal({"a|1", "b|2", "c|3"}, rows)
+        ' A key that ends another key, and a key listed twice, leave placed entries in place.
+        rows = {"ba|1", "b|2", "a|3"}
+        Assert.True(Sort.SortByList(rows, {"a", "ba"}))
+        Assert.Equal({"a|3", "ba|1", "b|2"}, rows)
+        rows = {"a|1", "b|2", "a|3"}
+        Assert.True(Sort.SortByList(rows, {"a", "b", "a"}))
+        Assert.Equal({"a|1", "b|2", "a|3"}, rows)
     End Sub
 
     <Fact>

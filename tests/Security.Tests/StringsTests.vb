@@ -74,6 +74,10 @@ Public Class StringsTests
         rows = {"b|2", "c|3", "a|1"}
         Assert.True(Strs.SortByList(rows, {"a", "b"}))
         Assert.Equal({"a|1", "b|2", "c|3"}, rows)
+        ' A key that ends another key takes only its own entry.
+        rows = {"ba|1", "b|2", "a|3"}
+        Assert.True(Strs.SortByList(rows, {"a", "ba"}))
+        Assert.Equal({"a|3", "ba|1", "b|2"}, rows)
         Assert.False(Strs.SortByList({Nothing, "a|1"}, {"a"}))
     End Sub
 

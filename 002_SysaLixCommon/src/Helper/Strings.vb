@@ -379,7 +379,7 @@ Namespace Helper
         End Function
         ''' <summary>
         ''' Reorders arrList in place, and the caller sees the change because arrays are references.
-        ''' For each key in list, the first entry from position x onward that contains key &amp;
+        ''' For each key in list, the first entry from position x onward that starts with key &amp;
         ''' addString is swapped into position x. Example: {"b|2","a|1"} with {"a","b"} gives
         ''' {"a|1","b|2"}.
         ''' </summary>
@@ -389,9 +389,9 @@ Namespace Helper
                 Dim tmp As String
                 For x = 0 To list.GetUpperBound(0)
                     For y = x To arrList.GetUpperBound(0)
-                        ' This is substring matching, not prefix matching. A key with no matching
-                        ' entry leaves position x as it is.
-                        If arrList(y).IndexOf(list(x) + addString) >= 0 Then
+                        ' The entry must start with the key. A key with no matching entry leaves
+                        ' position x as it is.
+                        If arrList(y).IndexOf(list(x) + addString) = 0 Then
                             tmp = arrList(x)
                             arrList(x) = arrList(y)
                             arrList(y) = tmp
