@@ -62,6 +62,8 @@ Public Class DevEnvTests
         Assert.Contains("'Assert.AreEqual(Save(fileName, total), Ваш Объект)", saveTest)
         Assert.EndsWith("'End Sub" & vbCrLf & "#End Region", saveTest)
         Assert.StartsWith("#Region ""AddTest Adds two numbers.""", CStr(CObj(tests(3)).methodTest))
+        ' A text of many thousand lines.
+        Assert.Equal("x" & vbCrLf, Helper.GetLastSubstring(String.Join(vbCrLf, Enumerable.Repeat("l", 33000)) & vbCrLf & "x", "x"))
 
         Dim testFile As String = "<Test()> Public Sub SaveTest()" & vbCrLf & "End Sub" & vbCrLf &
             "<SetUp()> Public Sub SetUpTest()" & vbCrLf & "End Sub" & vbCrLf

@@ -39,6 +39,8 @@ Public Class StringsTests
         Assert.Equal({"a", "b"}, parts)
         Assert.Equal({"l1", "l2", "l3" & vbLf & "x"}, Strs.StringToArray("l1" & vbCrLf & "l2" & vbCr & "l3" & vbLf & "x"))
         Assert.Null(Strs.StringToArray(""))
+        ' A source file of many thousand lines.
+        Assert.Equal(33000, Strs.StringToArray(String.Join(vbCrLf, Enumerable.Repeat("l", 33000))).Length)
         Assert.Equal("a,b,", Strs.ArrayToString({"a", "b"}, ","))
         Assert.Equal("a", Strs.Trim("--a--", "-"))
         Assert.Equal("c", Strs.Trim("abc", "ab"))

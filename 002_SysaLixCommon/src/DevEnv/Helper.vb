@@ -661,7 +661,7 @@ Namespace DevEnv
       Try
         ' Worked example: lines a, X1, b, X2, c with find "X" and countToUp 1 give "b", "X2", "c",
         ' each followed by vbCrLf. Lines are always rejoined with vbCrLf whatever the separator.
-        For i As Int16 = arrInput.GetUpperBound(0) To 0 Step -1
+        For i As Integer = arrInput.GetUpperBound(0) To 0 Step -1
           If arrInput(i).IndexOf(find) = -1 Then
             GetLastSubstring = arrInput(i) & vbCrLf & GetLastSubstring
           Else

@@ -712,7 +712,7 @@ Namespace Helper
             End Try
         End Function
         ''' <summary>
-        ''' Recursive splitter that collects pieces into arrSplit through ByRef. The first call must
+        ''' Splitter that collects pieces into arrSplit through ByRef. The first call must
         ''' pass count = -1, so the first piece lands in slot 0 and overwrites a seed array such as
         ''' {""}. Callers read arrSplit, not the return value. Example: "a,,b" gives {"a","","b"},
         ''' and "a,b," gives {"a","b"}.
@@ -721,7 +721,7 @@ Namespace Helper
                                      ByVal input As String, _
                                      ByVal splitter As String, _
                                      ByRef arrSplit As String(), _
-                                     Optional ByRef count As Short = -1, _
+                                     Optional ByRef count As Integer = -1, _
                                      Optional ByVal trimString As String = "" _
                                      ) As String()
             Try
@@ -732,8 +732,8 @@ Namespace Helper
                     If input.Length > 0 Then
                         count += 1
                         ' ReDim Preserve copies the whole array on every piece, and count is
-                        ' shared by ByRef across the recursion, so each level appends after the
-                        ' previous one.
+                        ' shared by ByRef with the calling level, so the last piece appends after
+                        ' the others.
                         ReDim Preserve arrSplit(count)
                         arrSplit(count) = Trim(input, trimString)
                     End If
@@ -741,18 +741,20 @@ Namespace Helper
                     ' so the ByRef array is the dependable result.
                     Return Nothing
                 Else
-                    count += 1
-                    ReDim Preserve arrSplit(count)
-                    arrSplit(count) = input.Substring(0, input.IndexOf(splitter))
-                    ' Pieces before a splitter are trimmed only when non-empty. The base case
-                    ' calls Trim unconditionally, which returns an empty or untrimmable piece
-                    ' unchanged.
-                    If trimString <> "" AndAlso arrSplit(count) <> "" AndAlso arrSplit(count) IsNot Nothing Then
-                        arrSplit(count) = Trim(arrSplit(count), trimString)
-                    End If
-                    input = input.Substring(input.IndexOf(splitter) + CInt(splitter.Length))
-                    ' One nested call per splitter found, so the call depth grows with the number
-                    ' of pieces.
+                    Do
+                        count += 1
+                        ReDim Preserve arrSplit(count)
+                        arrSplit(count) = input.Substring(0, input.IndexOf(splitter))
+                        ' Pieces before a splitter are trimmed only when non-empty. The base case
+                        ' calls Trim unconditionally, which returns an empty or untrimmable piece
+                        ' unchanged.
+                        If trimString <> "" AndAlso arrSplit(count) <> "" AndAlso arrSplit(count) IsNot Nothing Then
+                            arrSplit(count) = Trim(arrSplit(count), trimString)
+                        End If
+                        input = input.Substring(input.IndexOf(splitter) + CInt(splitter.Length))
+                    Loop While input.IndexOf(splitter) >= 0
+                    ' Every splitter is taken by the loop, so the nested call only adds the last
+                    ' piece, and the call depth stays at two however many pieces there are.
                     Split(input, splitter, arrSplit, count, trimString)
                     Return arrSplit
                 End If
