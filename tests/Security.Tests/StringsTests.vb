@@ -120,11 +120,14 @@ Public Class StringsTests
                 Assert.Equal("Жук", Strs.Convert1251To8859(iso, False))
                 ' DOS 866 places А to п 64 below Windows-1251 and р to я 16 below.
                 Assert.Equal(New Byte() {&H9F, &HE0, &HE0, &HA0}, Strs.StringToBytes(Strs.GetRusShift("Ярра")))
+                Assert.Equal(New String("а"c, 33000), Strs.GetRusShift(New String("р"c, 33000)))
                 ' Text written in code page 866 and read in 1251.
                 Dim dos As String = Strs.BytesToString(System.Text.Encoding.GetEncoding(866).GetBytes("Объект тень ОБЪЕКТ ТЕНЬ"))
                 Dim errorText As String = ""
                 Assert.Equal("Объект тень ОБЪЕКТ ТЕНЬ", Strs.UTF8CyrToWinCyr(dos, errorText))
                 Assert.Equal("", errorText)
+                ' A text of more than 32767 bytes.
+                Assert.Equal(String.Concat(Enumerable.Repeat("Объект тень ОБЪЕКТ ТЕНЬ", 800)), Strs.UTF8CyrToWinCyr(String.Concat(Enumerable.Repeat(dos, 800)), errorText))
                 Assert.Equal("abc", Strs.UTF8CyrToWinCyr("abc"))
             End Sub)
     End Sub

@@ -469,11 +469,11 @@ Namespace Helper
             ' character count. For example, "abc" is 3 bytes with upper bound 2, so it is returned
             ' as is.
             If buffer.Length >= arrBuffer.GetUpperBound(0) Then Return buffer
-            Dim last As Short = arrBuffer.GetUpperBound(0)
+            Dim last As Integer = arrBuffer.GetUpperBound(0)
             ' Two zero bytes after the text let every lookahead (i + 1 or i + 2) read past its end.
             ReDim Preserve arrBuffer(last + 2)
             Try
-                For i As Short = 0 To last
+                For i As Integer = 0 To last
                     Select Case arrBuffer(i)
                         Case 194 '0xC2
                             If arrBuffer(i + 1) = 152 Then tmp = "Ш" : i += 1
@@ -668,7 +668,7 @@ Namespace Helper
         Public Shared Function GetRusShift(ByVal input As String) As String
             Dim c As Byte
             Try
-                For i As Short = 0 To input.Length - 1
+                For i As Integer = 0 To input.Length - 1
                     ' Asc of the remainder reads only its first character, the one at i.
                     c = Asc(input.Substring(i))
                     If c >= 192 Then
