@@ -1069,6 +1069,7 @@ Namespace DevEnv
           End If
           If retVarString = "" Then
             MsgBox("Ошибка при замене End\sModule.* на     Friend Shared " & controlName & " As String = """ & controlText & """" & vbCrLf & "End Class", MsgBoxStyle.Critical)
+            Return False
           End If
 
           IO.FilesAndDir.WriteFile(fileName, retVarString, "")
@@ -1095,8 +1096,9 @@ Namespace DevEnv
 
       End With
 
-      ' False comes only from a Replace that returned Nothing. This method has no Try, so file
-      ' errors reach the caller unwrapped.
+      ' False comes from a file without an End Module or End Class line, which is left as it is,
+      ' or from a Replace that returned Nothing. This method has no Try, so file errors reach the
+      ' caller unwrapped.
       Return True
       'Запись текста в строковые ресурсы конец
     End Function
