@@ -39,6 +39,8 @@ Public Class StringsTests
         Assert.Equal({"a", "b"}, parts)
         Assert.Equal({"l1", "l2", "l3" & vbLf & "x"}, Strs.StringToArray("l1" & vbCrLf & "l2" & vbCr & "l3" & vbLf & "x"))
         Assert.Null(Strs.StringToArray(""))
+        ' A source file of many thousand lines.
+        Assert.Equal(33000, Strs.StringToArray(String.Join(vbCrLf, Enumerable.Repeat("l", 33000))).Length)
         Assert.Equal("a,b,", Strs.ArrayToString({"a", "b"}, ","))
         Assert.Equal("a", Strs.Trim("--a--", "-"))
         Assert.Equal("c", Strs.Trim("abc", "ab"))
@@ -74,6 +76,10 @@ Public Class StringsTests
         rows = {"b|2", "c|3", "a|1"}
         Assert.True(Strs.SortByList(rows, {"a", "b"}))
         Assert.Equal({"a|1", "b|2", "c|3"}, rows)
+        ' A key that ends another key takes only its own entry.
+        rows = {"ba|1", "b|2", "a|3"}
+        Assert.True(Strs.SortByList(rows, {"a", "ba"}))
+        Assert.Equal({"a|3", "ba|1", "b|2"}, rows)
         Assert.False(Strs.SortByList({Nothing, "a|1"}, {"a"}))
     End Sub
 
@@ -114,11 +120,14 @@ Public Class StringsTests
                 Assert.Equal("Жук", Strs.Convert1251To8859(iso, False))
                 ' DOS 866 places А to п 64 below Windows-1251 and р to я 16 below.
                 Assert.Equal(New Byte() {&H9F, &HE0, &HE0, &HA0}, Strs.StringToBytes(Strs.GetRusShift("Ярра")))
+                Assert.Equal(New String("а"c, 33000), Strs.GetRusShift(New String("р"c, 33000)))
                 ' Text written in code page 866 and read in 1251.
                 Dim dos As String = Strs.BytesToString(System.Text.Encoding.GetEncoding(866).GetBytes("Объект тень ОБЪЕКТ ТЕНЬ"))
                 Dim errorText As String = ""
                 Assert.Equal("Объект тень ОБЪЕКТ ТЕНЬ", Strs.UTF8CyrToWinCyr(dos, errorText))
                 Assert.Equal("", errorText)
+                ' A text of more than 32767 bytes.
+                Assert.Equal(String.Concat(Enumerable.Repeat("Объект тень ОБЪЕКТ ТЕНЬ", 800)), Strs.UTF8CyrToWinCyr(String.Concat(Enumerable.Repeat(dos, 800)), errorText))
                 Assert.Equal("abc", Strs.UTF8CyrToWinCyr("abc"))
             End Sub)
     End Sub

@@ -661,7 +661,7 @@ Namespace DevEnv
       Try
         ' Worked example: lines a, X1, b, X2, c with find "X" and countToUp 1 give "b", "X2", "c",
         ' each followed by vbCrLf. Lines are always rejoined with vbCrLf whatever the separator.
-        For i As Int16 = arrInput.GetUpperBound(0) To 0 Step -1
+        For i As Integer = arrInput.GetUpperBound(0) To 0 Step -1
           If arrInput(i).IndexOf(find) = -1 Then
             GetLastSubstring = arrInput(i) & vbCrLf & GetLastSubstring
           Else
@@ -1069,6 +1069,7 @@ Namespace DevEnv
           End If
           If retVarString = "" Then
             MsgBox("Ошибка при замене End\sModule.* на     Friend Shared " & controlName & " As String = """ & controlText & """" & vbCrLf & "End Class", MsgBoxStyle.Critical)
+            Return False
           End If
 
           IO.FilesAndDir.WriteFile(fileName, retVarString, "")
@@ -1095,8 +1096,9 @@ Namespace DevEnv
 
       End With
 
-      ' False comes only from a Replace that returned Nothing. This method has no Try, so file
-      ' errors reach the caller unwrapped.
+      ' False comes from a file without an End Module or End Class line, which is left as it is,
+      ' or from a Replace that returned Nothing. This method has no Try, so file errors reach the
+      ' caller unwrapped.
       Return True
       'Запись текста в строковые ресурсы конец
     End Function

@@ -379,7 +379,7 @@ Namespace Helper
         End Function
         ''' <summary>
         ''' Reorders arrList in place, and the caller sees the change because arrays are references.
-        ''' For each key in list, the first entry from position x onward that contains key &amp;
+        ''' For each key in list, the first entry from position x onward that starts with key &amp;
         ''' addString is swapped into position x. Example: {"b|2","a|1"} with {"a","b"} gives
         ''' {"a|1","b|2"}.
         ''' </summary>
@@ -389,9 +389,9 @@ Namespace Helper
                 Dim tmp As String
                 For x = 0 To list.GetUpperBound(0)
                     For y = x To arrList.GetUpperBound(0)
-                        ' This is substring matching, not prefix matching. A key with no matching
-                        ' entry leaves position x as it is.
-                        If arrList(y).IndexOf(list(x) + addString) >= 0 Then
+                        ' The entry must start with the key. A key with no matching entry leaves
+                        ' position x as it is.
+                        If arrList(y).IndexOf(list(x) + addString) = 0 Then
                             tmp = arrList(x)
                             arrList(x) = arrList(y)
                             arrList(y) = tmp
@@ -469,11 +469,11 @@ Namespace Helper
             ' character count. For example, "abc" is 3 bytes with upper bound 2, so it is returned
             ' as is.
             If buffer.Length >= arrBuffer.GetUpperBound(0) Then Return buffer
-            Dim last As Short = arrBuffer.GetUpperBound(0)
+            Dim last As Integer = arrBuffer.GetUpperBound(0)
             ' Two zero bytes after the text let every lookahead (i + 1 or i + 2) read past its end.
             ReDim Preserve arrBuffer(last + 2)
             Try
-                For i As Short = 0 To last
+                For i As Integer = 0 To last
                     Select Case arrBuffer(i)
                         Case 194 '0xC2
                             If arrBuffer(i + 1) = 152 Then tmp = "Ш" : i += 1
@@ -668,7 +668,7 @@ Namespace Helper
         Public Shared Function GetRusShift(ByVal input As String) As String
             Dim c As Byte
             Try
-                For i As Short = 0 To input.Length - 1
+                For i As Integer = 0 To input.Length - 1
                     ' Asc of the remainder reads only its first character, the one at i.
                     c = Asc(input.Substring(i))
                     If c >= 192 Then
@@ -712,7 +712,7 @@ Namespace Helper
             End Try
         End Function
         ''' <summary>
-        ''' Recursive splitter that collects pieces into arrSplit through ByRef. The first call must
+        ''' Splitter that collects pieces into arrSplit through ByRef. The first call must
         ''' pass count = -1, so the first piece lands in slot 0 and overwrites a seed array such as
         ''' {""}. Callers read arrSplit, not the return value. Example: "a,,b" gives {"a","","b"},
         ''' and "a,b," gives {"a","b"}.
@@ -721,7 +721,7 @@ Namespace Helper
                                      ByVal input As String, _
                                      ByVal splitter As String, _
                                      ByRef arrSplit As String(), _
-                                     Optional ByRef count As Short = -1, _
+                                     Optional ByRef count As Integer = -1, _
                                      Optional ByVal trimString As String = "" _
                                      ) As String()
             Try
@@ -732,8 +732,8 @@ Namespace Helper
                     If input.Length > 0 Then
                         count += 1
                         ' ReDim Preserve copies the whole array on every piece, and count is
-                        ' shared by ByRef across the recursion, so each level appends after the
-                        ' previous one.
+                        ' shared by ByRef with the calling level, so the last piece appends after
+                        ' the others.
                         ReDim Preserve arrSplit(count)
                         arrSplit(count) = Trim(input, trimString)
                     End If
@@ -741,18 +741,20 @@ Namespace Helper
                     ' so the ByRef array is the dependable result.
                     Return Nothing
                 Else
-                    count += 1
-                    ReDim Preserve arrSplit(count)
-                    arrSplit(count) = input.Substring(0, input.IndexOf(splitter))
-                    ' Pieces before a splitter are trimmed only when non-empty. The base case
-                    ' calls Trim unconditionally, which returns an empty or untrimmable piece
-                    ' unchanged.
-                    If trimString <> "" AndAlso arrSplit(count) <> "" AndAlso arrSplit(count) IsNot Nothing Then
-                        arrSplit(count) = Trim(arrSplit(count), trimString)
-                    End If
-                    input = input.Substring(input.IndexOf(splitter) + CInt(splitter.Length))
-                    ' One nested call per splitter found, so the call depth grows with the number
-                    ' of pieces.
+                    Do
+                        count += 1
+                        ReDim Preserve arrSplit(count)
+                        arrSplit(count) = input.Substring(0, input.IndexOf(splitter))
+                        ' Pieces before a splitter are trimmed only when non-empty. The base case
+                        ' calls Trim unconditionally, which returns an empty or untrimmable piece
+                        ' unchanged.
+                        If trimString <> "" AndAlso arrSplit(count) <> "" AndAlso arrSplit(count) IsNot Nothing Then
+                            arrSplit(count) = Trim(arrSplit(count), trimString)
+                        End If
+                        input = input.Substring(input.IndexOf(splitter) + CInt(splitter.Length))
+                    Loop While input.IndexOf(splitter) >= 0
+                    ' Every splitter is taken by the loop, so the nested call only adds the last
+                    ' piece, and the call depth stays at two however many pieces there are.
                     Split(input, splitter, arrSplit, count, trimString)
                     Return arrSplit
                 End If
