@@ -1,5 +1,4 @@
 using System;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace Photo
 {
@@ -9,33 +8,28 @@ namespace Photo
     /// </summary>
     public class PhotoItem
     {
-        private string _nameRenamed;
-        private readonly DateTime _dateTimeRenamed;
-        private readonly string _sizeRenamed;
-        private string _pathRenamed;
+        private string _name;
+        private readonly DateTime _dateTime;
+        private readonly string _size;
+        private string _path;
         private string _fullPath;
         private string _person;
 
         public PhotoItem(string filename)
         {
-            System.IO.FileInfo fileInfo;
             try
             {
-                fileInfo = new System.IO.FileInfo(filename);
+                System.IO.FileInfo fileInfo = new System.IO.FileInfo(filename);
                 // Integer division truncates, so a 1,500-byte file shows as "1 KB" and anything
                 // under 1,024 bytes as "0 KB".
-                _sizeRenamed = (fileInfo.Length / 1024).ToString("N0") + " KB";
-                _dateTimeRenamed = fileInfo.LastWriteTime;
-                _nameRenamed = fileInfo.Name;
-                _pathRenamed = fileInfo.DirectoryName;
-                return;
+                _size = (fileInfo.Length / 1024).ToString("N0") + " KB";
+                _dateTime = fileInfo.LastWriteTime;
+                _name = fileInfo.Name;
+                _path = fileInfo.DirectoryName;
             }
-            catch (Exception error)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(error);
-                Exception ex = error;
-                ProjectData.ClearProjectError();
-                return;
+                // A file that can't be read leaves its facts empty.
             }
         }
 
@@ -55,11 +49,11 @@ namespace Photo
         {
             get
             {
-                return _nameRenamed;
+                return _name;
             }
             set
             {
-                _nameRenamed = value;
+                _name = value;
             }
         }
 
@@ -67,7 +61,7 @@ namespace Photo
         {
             get
             {
-                return _dateTimeRenamed;
+                return _dateTime;
             }
         }
 
@@ -75,7 +69,7 @@ namespace Photo
         {
             get
             {
-                return _sizeRenamed;
+                return _size;
             }
         }
 
@@ -92,11 +86,11 @@ namespace Photo
         {
             get
             {
-                return _pathRenamed;
+                return _path;
             }
             set
             {
-                _pathRenamed = value;
+                _path = value;
             }
         }
 
