@@ -2,7 +2,6 @@ Imports System.Windows.Controls.Primitives
 Imports System.Windows.Threading
 Imports System.Reflection
 Imports System.Windows.Controls.Canvas
-Imports System.Object
 Imports System.Windows
 Imports System.Windows.Input
 Imports System.Windows.Media
@@ -20,7 +19,7 @@ Public Class WpfColorPicker
 
     Public IsEsc As Boolean = False
     Private Frame As UserControl
-    Private _isMeLoad As Boolean = False
+    Private _isLoaded As Boolean = False
 
 #End Region
 
@@ -57,9 +56,7 @@ Public Class WpfColorPicker
                 Try
                     ' If reading or casting the brush fails, the cell stays blank and has no
                     ' handlers, but it still takes its grid slot.
-                    Dim myBrush As Object = brushList(colorCount).GetValue(Nothing, Nothing)
-                    Dim myBrush2 As SolidColorBrush = myBrush
-                    Frame.square.Fill = myBrush2
+                    Frame.square.Fill = CType(brushList(colorCount).GetValue(Nothing, Nothing), SolidColorBrush)
                     Frame.ToolTip = brushList(colorCount).Name
 
                     AddHandler Frame.LeftButtonDown, AddressOf frame_LeftButtonDown
@@ -92,7 +89,7 @@ Public Class WpfColorPicker
 
         ' Set last, so that SetColor's assignment to SelectedColor during load does not raise
         ' NewColor.
-        _isMeLoad = True
+        _isLoaded = True
 
     End Sub
 
@@ -114,7 +111,7 @@ Public Class WpfColorPicker
     End Sub
 
     Private Sub ColorPicker_SelectedColorChanged(ByVal sender As Object, ByVal e As RoutedPropertyChangedEventArgs(Of Color))
-        If Not _isMeLoad Then
+        If Not _isLoaded Then
             Exit Sub
         End If
 
