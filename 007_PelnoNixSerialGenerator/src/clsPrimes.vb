@@ -1,6 +1,5 @@
 Public Class clsPrimes
     Private Shared cb As PrimeNum
-    Private Delegate Function GetLong() As Long
     Private Shared maxnum As Long
     Public Shared Function IsPrime(ByVal TestPrime As Long) As Boolean
         Dim z As Long
@@ -34,8 +33,7 @@ Public Class clsPrimes
         t.Start()
     End Sub
     Private Shared Sub Start()
-        Dim g As GetLong = AddressOf GetLongPrime
-        cb.PrimeNumber(g())
+        cb.PrimeNumber(GetLongPrime())
         ' Later IsPrime calls then stop reporting.
         cb = Nothing
     End Sub
