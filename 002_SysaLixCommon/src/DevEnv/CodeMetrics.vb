@@ -79,7 +79,7 @@ Namespace DevEnv
         '*** получение кол-ва строк заканчивающихся символом подчеркивания - _
         tempMetrics.logicalLines = GetCountLogicalLines(procedureText)
         '*** получение кол-ва строк содержащие код
-        tempMetrics.linesOfCode = (tempMetrics.totalLinesProcedure - tempMetrics.commnentsLine - tempMetrics.logicalLines - tempMetrics.emptyLinesCount).ToString
+        tempMetrics.linesOfCode = tempMetrics.totalLinesProcedure - tempMetrics.commnentsLine - tempMetrics.logicalLines - tempMetrics.emptyLinesCount
         '*** Цикломатической сложности
         tempMetrics.cyclomaticComplexity = GetCyclomaticComplexity(procedureText)
 
