@@ -462,8 +462,7 @@ Namespace DevEnv
       With New RegexExp.FindReplace(selectionText)
         ' Попробуем поискать сабрутину
         Try
-          Dim find As String = ProcedureName
-          Dim result As String = .GetOneMatch(find, False, RegexExp.FindReplace.regexExpOptions.CMWC)
+          Dim result As String = .GetOneMatch(ProcedureName, False, RegexExp.FindReplace.regexExpOptions.CMWC)
 
           '-- 1 вид -----------------------------------------------------------------------
           If Not result = "" Then
