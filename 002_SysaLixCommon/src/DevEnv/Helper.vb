@@ -599,31 +599,31 @@ Namespace DevEnv
         Try
           ' The SetUp and TearDown alternatives end at \r, so the test file needs CR line endings
           ' for them to be found.
-          Dim arrMissingTests As ArrayList = .GetMatchArrayList("<Test\(\).*?Public\sSub\s.*?\)|<SetUp..>.*?\r|<TearDown..>.*?\r", False, RegexExp.FindReplace.regexExpOptions.CMSWC, False)
+          Dim arrExistingTests As ArrayList = .GetMatchArrayList("<Test\(\).*?Public\sSub\s.*?\)|<SetUp..>.*?\r|<TearDown..>.*?\r", False, RegexExp.FindReplace.regexExpOptions.CMSWC, False)
 
-          For i As Int16 = 0 To arrMissingTests.Count - 1
-            arrMissingTests(i) = GetProcedureName(arrMissingTests(i))
+          For i As Int16 = 0 To arrExistingTests.Count - 1
+            arrExistingTests(i) = GetProcedureName(arrExistingTests(i))
           Next
 
-          Dim strMissinfTests As String = "" 'Текст не охваченных тестами процедур
+          Dim strMissingTests As String = "" 'Текст не охваченных тестами процедур
           Dim exists As Boolean
 
           For i As Int16 = 0 To arrTests.Count - 1
             exists = False
-            For j As Int16 = 0 To arrMissingTests.Count - 1
+            For j As Int16 = 0 To arrExistingTests.Count - 1
               ' A test counts as present only when its declared name equals the procedure name
               ' plus "Test". arrTests must hold testMethods entries, which are read here through
               ' late binding.
-              If arrTests(i).methodName & "Test" = arrMissingTests(j) Then
+              If arrTests(i).methodName & "Test" = arrExistingTests(j) Then
                 exists = True
                 Exit For
               End If
             Next
             ' Missing tests are appended in arrTests order, each followed by a blank line. An
             ' empty result means every entry was found.
-            If Not exists Then strMissinfTests &= arrTests(i).methodTest & vbCrLf & vbCrLf
+            If Not exists Then strMissingTests &= arrTests(i).methodTest & vbCrLf & vbCrLf
           Next
-          Return strMissinfTests
+          Return strMissingTests
         Catch ex As Exception
 
           Throw New Exception("Ошибка в CreateTests.GetMissingTests (Получаю текст тестовой программы, для которой необходимо вставить отсутсвующие тесты.)" & vbCrLf & _
