@@ -311,11 +311,11 @@ Namespace DevEnv
       Try
 
         ''  REGION test `ProcedureName` BEGIN
-        Dim iComment As String = GetProcedureDescription(input)   'комментарий тестируемой процедуры
+        Dim procDescription As String = GetProcedureDescription(input)   'комментарий тестируемой процедуры
         ' CType(vbCrLf, Char) keeps only the first character, so the split is on vbCr alone. The
         ' line feed would start the next piece, but only piece 0 is kept. Example: "Builds a test"
         ' & vbCrLf & "more" gives "Builds a test".
-        iComment = iComment.Split(CType(vbCrLf, Char))(0)         'берём только первую строку
+        procDescription = procDescription.Split(CType(vbCrLf, Char))(0)  'берём только первую строку
         ' GetVariables takes input ByRef and overwrites it with the generated "'Dim name As Type =
         ' Nothing" lines, or with an empty string when no parameter is found. From here on, input
         ' no longer holds the procedure text, and variables holds the parameter names joined by ",
@@ -329,7 +329,7 @@ Namespace DevEnv
         Dim procName As String = GetProcedureName(retVar)    ' имя тестируемой процедуры
         Dim procedureTest As String = "" & _
             "'<Test()> Public Sub " & procName & "Test()" & vbCrLf & _
-            "'Console.WriteLine(vbTab & """ & procName & "Test - Начало - " & iComment & """)" & vbCrLf & _
+            "'Console.WriteLine(vbTab & """ & procName & "Test - Начало - " & procDescription & """)" & vbCrLf & _
                                 body & vbCrLf & _
             "'Assert.AreEqual(" & procName & "(" & variables & "), Ваш Объект)" & vbCrLf & _
                 "    'Console.WriteLine(vbTab & """ & procName & " - 1 точка пройдена"")" & _
