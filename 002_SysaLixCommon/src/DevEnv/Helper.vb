@@ -255,7 +255,6 @@ Namespace DevEnv
           arrListOfProcedures = .GetMatchArrayList(ProcedureComment, False, RegexExp.FindReplace.regexExpOptions.CMSWC, False)
 
           'строим тесты для каждой процедуры начало
-          Dim tmpProcedureContent As String = ""
           For i As Int16 = 0 To arrListOfProcedures.Count - 1
             procName = GetProcedureName(arrListOfProcedures(i), "")
             ' Constructors, and matches whose name could not be read, get no test.
@@ -277,7 +276,6 @@ Namespace DevEnv
               ' summary become plain commented lines in the test file.
               testMethod.methodTest = testMethod.methodTest.Replace("'''", "'")
               arrTests.Add(testMethod)
-              tmpProcedureContent &= testMethod.methodTest & vbCrLf & vbCrLf
             End If
           Next
           'строим тесты для каждой процедуры конец
