@@ -407,7 +407,6 @@ Namespace RegexExp
 				Dim i As Short
 				For i = 0s To CType(sArray.GetUpperBound(0), Short)
 					If sArray(i) IsNot Nothing Then
-						strRowString = CStr(sArray(i))
 						' Every occurrence of the marker "></\str/\regex/\><" in replacement is
 						' swapped for the matched text. For example, replacement "[" & marker &
 						' "]" with match "abc" gives "[abc]".
