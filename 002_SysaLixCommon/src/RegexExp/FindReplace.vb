@@ -724,7 +724,7 @@ Namespace RegexExp
                     s = FilesAndDir.FileToString(str, "", "")
                     Dim fileReplaced As Boolean = False
                     For j = 0s To CType(expressions.GetUpperBound(0s), Short)
-                        Dim ar() As String = CType(expressions(j).Split(CChar(separator)), String())
+                        Dim ar() As String = expressions(j).Split(CChar(separator))
                         Me.TextToParse = s
                         ' An empty pattern field, or a pattern starting with "#", marks the rule
                         ' as skipped, which lets rule lists carry comment lines.
