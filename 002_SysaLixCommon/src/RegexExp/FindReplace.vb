@@ -616,8 +616,7 @@ Namespace RegexExp
 
 			Try
 				Dim rRegexs As Regex = regexEnums(RegexExp, regexOption)
-				Dim objMatchCollection As MatchCollection = rRegexs.Matches(m_TextToParse)
-				Return objMatchCollection
+				Return rRegexs.Matches(m_TextToParse)
 			Catch ex As Exception
 				Throw New Exception("Ошибка в FindReplace.GetMatchCollection (Получить MatchCollection совпадших с образцом)" & _
 									vbNewLine & "данные в момент ошибки" & vbNewLine & _
