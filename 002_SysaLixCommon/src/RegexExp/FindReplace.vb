@@ -679,16 +679,16 @@ Namespace RegexExp
 			Dim nI As Integer
 			Dim sInfo(0) As String
 
-			Dim objGuoup As Group
+			Dim objGroup As Group
 
 			Dim nC As Integer = 0
 			Try
 				' Collects this group from myMatch and from every later match, skipping empty
 				' values.
 				Do While myMatch.Success
-					objGuoup = myMatch.Groups(grouphNumber)
-					If objGuoup.Value IsNot Nothing AndAlso objGuoup.Value <> "" Then
-						sInfo(nC) = objGuoup.Value
+					objGroup = myMatch.Groups(grouphNumber)
+					If objGroup.Value IsNot Nothing AndAlso objGroup.Value <> "" Then
+						sInfo(nC) = objGroup.Value
 						nC += 1
 						' The array is kept one slot ahead of the count.
 						ReDim Preserve sInfo(nC)
