@@ -676,7 +676,6 @@ Namespace RegexExp
 		''' <returns>массив совпадений для группы</returns>
 		''' <remarks>возвращает массив совпадений из данных по номеру группы</remarks>
 		Public Function GetGroupsByNumber(ByVal myMatch As Match, ByVal grouphNumber As Short) As String()
-			Dim nI As Integer
 			Dim sInfo(0) As String
 
 			Dim objGroup As Group
