@@ -476,7 +476,7 @@ Namespace RegexExp
                                   Optional ByVal regexOption As regexExpOptions = regexExpOptions.CMSWC _
                               ) As Short
             Dim x As Short
-            Dim fct As Short = 1s
+            Dim stepSize As Short = 1s
             Dim i As Short
             ' A separate instance is used, so this instance's TextToParse is left untouched by the
             ' search.
@@ -489,7 +489,7 @@ Namespace RegexExp
             ' For a bottom-up search the bounds are swapped and the step becomes -1. For example,
             ' first=2, last=5 scans 5, 4, 3, 2.
             If direction = False Then
-                fct = -1s
+                stepSize = -1s
                 Dim tmp As Short = first
                 first = last
                 last = tmp
@@ -497,13 +497,13 @@ Namespace RegexExp
             Try
                 ' first and last must lie inside stringArray. An index outside it raises an
                 ' exception that is wrapped below.
-                For i = first To last Step fct
-                    Dim sK As String = stringArray(i)
+                For i = first To last Step stepSize
+                    Dim line As String = stringArray(i)
                     If stringArray(i) IsNot Nothing Then
                         Dim j As Short
                         For j = 0s To CType(f.GetUpperBound(0), Short)
-                            If f(j) = "" OrElse sK.IndexOf(f(j)) <> 0 Then
-                                frgx.TextToParse = sK
+                            If f(j) = "" OrElse line.IndexOf(f(j)) <> 0 Then
+                                frgx.TextToParse = line
                                 ' GetOneMatch returns Nothing for an empty line or a failed
                                 ' pattern. In VB, Nothing = "" is True, so such lines count as no
                                 ' match.
