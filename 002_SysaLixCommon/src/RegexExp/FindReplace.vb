@@ -715,15 +715,15 @@ Namespace RegexExp
         Public Function RegexFolderReplacement(ByVal fileList() As String, ByVal expressions() As String, Optional ByVal separator As String = "#") As Boolean
             Dim BReplaced As Boolean
             Dim i, j As Short
-            Dim s As String = ""
+            Dim fileText As String = ""
             Try
                 For i = 0s To CType(fileList.GetUpperBound(0s), Short)
-                    Dim str As String = fileList(i)
-                    s = FilesAndDir.FileToString(str, "", "")
+                    Dim fileName As String = fileList(i)
+                    fileText = FilesAndDir.FileToString(fileName, "", "")
                     Dim fileReplaced As Boolean = False
                     For j = 0s To CType(expressions.GetUpperBound(0s), Short)
                         Dim ar() As String = expressions(j).Split(CChar(separator))
-                        Me.TextToParse = s
+                        Me.TextToParse = fileText
                         ' An empty pattern field, or a pattern starting with "#", marks the rule
                         ' as skipped, which lets rule lists carry comment lines.
                         If ar(0s).Length > 0s And ar(0s).IndexOf("#") <> 0s Then
@@ -740,7 +740,7 @@ Namespace RegexExp
                             ' "no change" and the previous text is kept. Rules run in order, each
                             ' on the output of the one before.
                             If tmp.Length > 0 Then
-                                s = tmp
+                                fileText = tmp
                                 fileReplaced = True
                                 BReplaced = True
                             End If
@@ -749,7 +749,7 @@ Namespace RegexExp
                     ' Each file is written once, after all rules, and only if at least one rule
                     ' changed its text.
                     'записываем файл один раз
-                    If fileReplaced Then FilesAndDir.WriteFile(str, s, "")
+                    If fileReplaced Then FilesAndDir.WriteFile(fileName, fileText, "")
                 Next i
                 If BReplaced Then
                     Return True
