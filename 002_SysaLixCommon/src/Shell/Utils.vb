@@ -7,7 +7,7 @@ Imports System.Diagnostics
 
 Namespace Shell
 ''' <summary>
-''' Process, shell and registry helpers. The instance members share field p, so KillProcess() acts
+''' Process, shell and registry helpers. The instance members share field startedProcess, so KillProcess() acts
 ''' on the last process started by StartAppAndWait on the same instance.
 ''' </summary>
 Public Class Utils
@@ -15,11 +15,11 @@ Public Class Utils
     ''' <summary>
     ''' Set by StartAppAndWait and read by the parameterless KillProcess.
     ''' </summary>
-    Dim p As System.Diagnostics.Process
+    Dim startedProcess As System.Diagnostics.Process
 
     Public Function KillProcess() As Boolean
-        If p IsNot Nothing AndAlso Not p.HasExited Then
-            p.Kill()
+        If startedProcess IsNot Nothing AndAlso Not startedProcess.HasExited Then
+            startedProcess.Kill()
             Return True
         End If
     End Function
@@ -98,7 +98,7 @@ Public Class Utils
 
     ''' <summary>
     ''' UseShellExecute is False here, so fileName must be an executable, not a document. The
-    ''' started process is kept in p so KillProcess() can stop it. Waiting has no timeout.
+    ''' started process is kept in startedProcess so KillProcess() can stop it. Waiting has no timeout.
     ''' </summary>
     Public Function StartAppAndWait(ByVal fileName As String, ByVal arguments As String, ByVal windowStyle As WindowStyle, Optional ByVal isWait As Boolean = True) As Boolean
         Dim startInfo As New ProcessStartInfo
@@ -107,9 +107,9 @@ Public Class Utils
             startInfo.Arguments = arguments
             startInfo.WindowStyle = windowStyle
             startInfo.UseShellExecute = False
-            p = New Diagnostics.Process
-            p = Diagnostics.Process.Start(startInfo)
-            If p Is Nothing Then
+            startedProcess = New Diagnostics.Process
+            startedProcess = Diagnostics.Process.Start(startInfo)
+            If startedProcess Is Nothing Then
                 Wrapper.ShowError(Errors.StartAppAndWait_1 & vbNewLine & "Error in Utils.StartAppAndWait " & vbNewLine & _
                        "details: " & vbNewLine & _
                        "fileName = " & fileName.ToString & vbNewLine & _
@@ -119,8 +119,8 @@ Public Class Utils
                        MessageType.Errors, True, False, True)
                 Exit Function
             End If
-            If isWait AndAlso (Not p Is Nothing) Then
-                p.WaitForExit()
+            If isWait AndAlso (Not startedProcess Is Nothing) Then
+                startedProcess.WaitForExit()
             End If
             StartAppAndWait = True
         Catch ex As Exception
