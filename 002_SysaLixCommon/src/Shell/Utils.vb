@@ -75,7 +75,7 @@ Public Class Utils
             startInfo.Arguments = arguments
             startInfo.WindowStyle = windowStyle
 
-            Dim procProcess As New Process
+            Dim procProcess As Process
 
             procProcess = System.Diagnostics.Process.Start(startInfo)
 
@@ -107,7 +107,6 @@ Public Class Utils
             startInfo.Arguments = arguments
             startInfo.WindowStyle = windowStyle
             startInfo.UseShellExecute = False
-            startedProcess = New Diagnostics.Process
             startedProcess = Diagnostics.Process.Start(startInfo)
             If startedProcess Is Nothing Then
                 Wrapper.ShowError(Errors.StartAppAndWait_1 & vbNewLine & "Error in Utils.StartAppAndWait " & vbNewLine & _
