@@ -322,7 +322,7 @@ Public Class Utils
                     Return proc.Handle
                 End If
             Next
-            Return 0
+            Return IntPtr.Zero
         Catch ex As Exception
             Throw New Exception("Error in Utils.FindProcess by window title" & vbNewLine & _
                  "details: " & vbNewLine & _
