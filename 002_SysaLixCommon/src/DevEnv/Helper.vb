@@ -255,7 +255,6 @@ Namespace DevEnv
           arrListOfProcedures = .GetMatchArrayList(ProcedureComment, False, RegexExp.FindReplace.regexExpOptions.CMSWC, False)
 
           'строим тесты для каждой процедуры начало
-          Dim tmpProcedureContent As String = ""
           For i As Int16 = 0 To arrListOfProcedures.Count - 1
             procName = GetProcedureName(arrListOfProcedures(i), "")
             ' Constructors, and matches whose name could not be read, get no test.
@@ -277,7 +276,6 @@ Namespace DevEnv
               ' summary become plain commented lines in the test file.
               testMethod.methodTest = testMethod.methodTest.Replace("'''", "'")
               arrTests.Add(testMethod)
-              tmpProcedureContent &= testMethod.methodTest & vbCrLf & vbCrLf
             End If
           Next
           'строим тесты для каждой процедуры конец
@@ -311,11 +309,11 @@ Namespace DevEnv
       Try
 
         ''  REGION test `ProcedureName` BEGIN
-        Dim iComment As String = GetProcedureDescription(input)   'комментарий тестируемой процедуры
+        Dim procDescription As String = GetProcedureDescription(input)   'комментарий тестируемой процедуры
         ' CType(vbCrLf, Char) keeps only the first character, so the split is on vbCr alone. The
         ' line feed would start the next piece, but only piece 0 is kept. Example: "Builds a test"
         ' & vbCrLf & "more" gives "Builds a test".
-        iComment = iComment.Split(CType(vbCrLf, Char))(0)         'берём только первую строку
+        procDescription = procDescription.Split(CType(vbCrLf, Char))(0)  'берём только первую строку
         ' GetVariables takes input ByRef and overwrites it with the generated "'Dim name As Type =
         ' Nothing" lines, or with an empty string when no parameter is found. From here on, input
         ' no longer holds the procedure text, and variables holds the parameter names joined by ",
@@ -329,7 +327,7 @@ Namespace DevEnv
         Dim procName As String = GetProcedureName(retVar)    ' имя тестируемой процедуры
         Dim procedureTest As String = "" & _
             "'<Test()> Public Sub " & procName & "Test()" & vbCrLf & _
-            "'Console.WriteLine(vbTab & """ & procName & "Test - Начало - " & iComment & """)" & vbCrLf & _
+            "'Console.WriteLine(vbTab & """ & procName & "Test - Начало - " & procDescription & """)" & vbCrLf & _
                                 body & vbCrLf & _
             "'Assert.AreEqual(" & procName & "(" & variables & "), Ваш Объект)" & vbCrLf & _
                 "    'Console.WriteLine(vbTab & """ & procName & " - 1 точка пройдена"")" & _
@@ -462,8 +460,7 @@ Namespace DevEnv
       With New RegexExp.FindReplace(selectionText)
         ' Попробуем поискать сабрутину
         Try
-          Dim find As String = ProcedureName
-          Dim result As String = .GetOneMatch(find, False, RegexExp.FindReplace.regexExpOptions.CMWC)
+          Dim result As String = .GetOneMatch(ProcedureName, False, RegexExp.FindReplace.regexExpOptions.CMWC)
 
           '-- 1 вид -----------------------------------------------------------------------
           If Not result = "" Then
@@ -600,31 +597,31 @@ Namespace DevEnv
         Try
           ' The SetUp and TearDown alternatives end at \r, so the test file needs CR line endings
           ' for them to be found.
-          Dim arrMissingTests As ArrayList = .GetMatchArrayList("<Test\(\).*?Public\sSub\s.*?\)|<SetUp..>.*?\r|<TearDown..>.*?\r", False, RegexExp.FindReplace.regexExpOptions.CMSWC, False)
+          Dim arrExistingTests As ArrayList = .GetMatchArrayList("<Test\(\).*?Public\sSub\s.*?\)|<SetUp..>.*?\r|<TearDown..>.*?\r", False, RegexExp.FindReplace.regexExpOptions.CMSWC, False)
 
-          For i As Int16 = 0 To arrMissingTests.Count - 1
-            arrMissingTests(i) = GetProcedureName(arrMissingTests(i))
+          For i As Int16 = 0 To arrExistingTests.Count - 1
+            arrExistingTests(i) = GetProcedureName(arrExistingTests(i))
           Next
 
-          Dim strMissinfTests As String = "" 'Текст не охваченных тестами процедур
+          Dim strMissingTests As String = "" 'Текст не охваченных тестами процедур
           Dim exists As Boolean
 
           For i As Int16 = 0 To arrTests.Count - 1
             exists = False
-            For j As Int16 = 0 To arrMissingTests.Count - 1
+            For j As Int16 = 0 To arrExistingTests.Count - 1
               ' A test counts as present only when its declared name equals the procedure name
               ' plus "Test". arrTests must hold testMethods entries, which are read here through
               ' late binding.
-              If arrTests(i).methodName & "Test" = arrMissingTests(j) Then
+              If arrTests(i).methodName & "Test" = arrExistingTests(j) Then
                 exists = True
                 Exit For
               End If
             Next
             ' Missing tests are appended in arrTests order, each followed by a blank line. An
             ' empty result means every entry was found.
-            If Not exists Then strMissinfTests &= arrTests(i).methodTest & vbCrLf & vbCrLf
+            If Not exists Then strMissingTests &= arrTests(i).methodTest & vbCrLf & vbCrLf
           Next
-          Return strMissinfTests
+          Return strMissingTests
         Catch ex As Exception
 
           Throw New Exception("Ошибка в CreateTests.GetMissingTests (Получаю текст тестовой программы, для которой необходимо вставить отсутсвующие тесты.)" & vbCrLf & _

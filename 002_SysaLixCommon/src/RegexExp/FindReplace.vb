@@ -407,7 +407,6 @@ Namespace RegexExp
 				Dim i As Short
 				For i = 0s To CType(sArray.GetUpperBound(0), Short)
 					If sArray(i) IsNot Nothing Then
-						strRowString = CStr(sArray(i))
 						' Every occurrence of the marker "></\str/\regex/\><" in replacement is
 						' swapped for the matched text. For example, replacement "[" & marker &
 						' "]" with match "abc" gives "[abc]".
@@ -477,7 +476,7 @@ Namespace RegexExp
                                   Optional ByVal regexOption As regexExpOptions = regexExpOptions.CMSWC _
                               ) As Short
             Dim x As Short
-            Dim fct As Short = 1s
+            Dim stepSize As Short = 1s
             Dim i As Short
             ' A separate instance is used, so this instance's TextToParse is left untouched by the
             ' search.
@@ -490,7 +489,7 @@ Namespace RegexExp
             ' For a bottom-up search the bounds are swapped and the step becomes -1. For example,
             ' first=2, last=5 scans 5, 4, 3, 2.
             If direction = False Then
-                fct = -1s
+                stepSize = -1s
                 Dim tmp As Short = first
                 first = last
                 last = tmp
@@ -498,13 +497,13 @@ Namespace RegexExp
             Try
                 ' first and last must lie inside stringArray. An index outside it raises an
                 ' exception that is wrapped below.
-                For i = first To last Step fct
-                    Dim sK As String = stringArray(i)
+                For i = first To last Step stepSize
+                    Dim line As String = stringArray(i)
                     If stringArray(i) IsNot Nothing Then
                         Dim j As Short
                         For j = 0s To CType(f.GetUpperBound(0), Short)
-                            If f(j) = "" OrElse sK.IndexOf(f(j)) <> 0 Then
-                                frgx.TextToParse = sK
+                            If f(j) = "" OrElse line.IndexOf(f(j)) <> 0 Then
+                                frgx.TextToParse = line
                                 ' GetOneMatch returns Nothing for an empty line or a failed
                                 ' pattern. In VB, Nothing = "" is True, so such lines count as no
                                 ' match.
@@ -617,8 +616,7 @@ Namespace RegexExp
 
 			Try
 				Dim rRegexs As Regex = regexEnums(RegexExp, regexOption)
-				Dim objMatchCollection As MatchCollection = rRegexs.Matches(m_TextToParse)
-				Return objMatchCollection
+				Return rRegexs.Matches(m_TextToParse)
 			Catch ex As Exception
 				Throw New Exception("Ошибка в FindReplace.GetMatchCollection (Получить MatchCollection совпадших с образцом)" & _
 									vbNewLine & "данные в момент ошибки" & vbNewLine & _
@@ -678,19 +676,18 @@ Namespace RegexExp
 		''' <returns>массив совпадений для группы</returns>
 		''' <remarks>возвращает массив совпадений из данных по номеру группы</remarks>
 		Public Function GetGroupsByNumber(ByVal myMatch As Match, ByVal grouphNumber As Short) As String()
-			Dim nI As Integer
 			Dim sInfo(0) As String
 
-			Dim objGuoup As Group
+			Dim objGroup As Group
 
 			Dim nC As Integer = 0
 			Try
 				' Collects this group from myMatch and from every later match, skipping empty
 				' values.
 				Do While myMatch.Success
-					objGuoup = myMatch.Groups(grouphNumber)
-					If objGuoup.Value IsNot Nothing AndAlso objGuoup.Value <> "" Then
-						sInfo(nC) = objGuoup.Value
+					objGroup = myMatch.Groups(grouphNumber)
+					If objGroup.Value IsNot Nothing AndAlso objGroup.Value <> "" Then
+						sInfo(nC) = objGroup.Value
 						nC += 1
 						' The array is kept one slot ahead of the count.
 						ReDim Preserve sInfo(nC)
@@ -718,15 +715,15 @@ Namespace RegexExp
         Public Function RegexFolderReplacement(ByVal fileList() As String, ByVal expressions() As String, Optional ByVal separator As String = "#") As Boolean
             Dim BReplaced As Boolean
             Dim i, j As Short
-            Dim s As String = ""
+            Dim fileText As String = ""
             Try
                 For i = 0s To CType(fileList.GetUpperBound(0s), Short)
-                    Dim str As String = fileList(i)
-                    s = FilesAndDir.FileToString(str, "", "")
+                    Dim fileName As String = fileList(i)
+                    fileText = FilesAndDir.FileToString(fileName, "", "")
                     Dim fileReplaced As Boolean = False
                     For j = 0s To CType(expressions.GetUpperBound(0s), Short)
-                        Dim ar() As String = CType(expressions(j).Split(CChar(separator)), String())
-                        Me.TextToParse = s
+                        Dim ar() As String = expressions(j).Split(CChar(separator))
+                        Me.TextToParse = fileText
                         ' An empty pattern field, or a pattern starting with "#", marks the rule
                         ' as skipped, which lets rule lists carry comment lines.
                         If ar(0s).Length > 0s And ar(0s).IndexOf("#") <> 0s Then
@@ -743,7 +740,7 @@ Namespace RegexExp
                             ' "no change" and the previous text is kept. Rules run in order, each
                             ' on the output of the one before.
                             If tmp.Length > 0 Then
-                                s = tmp
+                                fileText = tmp
                                 fileReplaced = True
                                 BReplaced = True
                             End If
@@ -752,7 +749,7 @@ Namespace RegexExp
                     ' Each file is written once, after all rules, and only if at least one rule
                     ' changed its text.
                     'записываем файл один раз
-                    If fileReplaced Then FilesAndDir.WriteFile(str, s, "")
+                    If fileReplaced Then FilesAndDir.WriteFile(fileName, fileText, "")
                 Next i
                 If BReplaced Then
                     Return True
