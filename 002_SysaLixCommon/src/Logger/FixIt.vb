@@ -532,12 +532,12 @@ Public Class FixIt
         Try
             If Not System.IO.File.Exists(appConfigFile) Then Return Nothing
 
-            Dim appshettings As New SysaLix.Common.XML.AppSettings(appConfigFile, True, "", "appSettings")
-            If Not appshettings.KeyExists(key) Then Return Nothing
+            Dim settings As New SysaLix.Common.XML.AppSettings(appConfigFile, True, "", "appSettings")
+            If Not settings.KeyExists(key) Then Return Nothing
 
-            GetValueFromAppConfig = appshettings.GetValue(key)
-            appshettings.Dispose()
-            appshettings = Nothing
+            GetValueFromAppConfig = settings.GetValue(key)
+            settings.Dispose()
+            settings = Nothing
         Catch
             GetValueFromAppConfig = ""
         End Try
@@ -545,9 +545,9 @@ Public Class FixIt
 
     Private Function SaveValueToAppConfig(ByVal key As String, ByVal value As String, Optional ByVal type As String = "String", Optional ByVal description As String = "") As Boolean
         Try
-            Dim appshettings As New SysaLix.Common.XML.AppSettings(appConfigFile, True, "", "appSettings")
-            appshettings.Add(key, value, type, description)
-            appshettings.Dispose()
+            Dim settings As New SysaLix.Common.XML.AppSettings(appConfigFile, True, "", "appSettings")
+            settings.Add(key, value, type, description)
+            settings.Dispose()
         Catch glex As Exception
             Throw New Exception(FixIt.ErrorDetails(glex))
         End Try
