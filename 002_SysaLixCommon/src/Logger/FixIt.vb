@@ -766,7 +766,7 @@ Public Class FixIt
                         End If
                         arrList(i2) = ""
                         ' The rewritten line uses m_separator, not the separator argument, and the
-                        ' white colour "(255,255,255)"; getStarTimeAndDuration later reads the
+                        ' white colour "(255,255,255)"; getDuration later reads the
                         ' "Продолжительность - ..." text back.
                         arrList(i1) = temp(0) & " - Start = " & "Продолжительность - " & temp(3) & " сек. " & temp(4) & " мсек." & m_separator & getProcessName(temp(0)) & "(255,255,255)"
                         For j As Byte = 5 To temp.GetUpperBound(0)
@@ -1074,7 +1074,7 @@ Public Class FixIt
                 ' is always the following number, while rows keep the input index, so blank input
                 ' lines leave Nothing rows.
                 If i1 = 0 Or i1 = arrList.GetUpperBound(0) - 1 Then
-                    result(i1 + 1) = iRole.ToString & separator & parsStr(0) & separator & CStr(iRole + 1).ToString & separator & parsStr(1) & separator & "End" & separator & getStarTimeAndDuration(parsStr(0))
+                    result(i1 + 1) = iRole.ToString & separator & parsStr(0) & separator & CStr(iRole + 1).ToString & separator & parsStr(1) & separator & "End" & separator & getDuration(parsStr(0))
                     For i2 = 2 To parsStr.GetUpperBound(0)
                         result(i1 + 1) &= separator & parsStr(i2)
                     Next
@@ -1082,7 +1082,7 @@ Public Class FixIt
                     Continue For
                 End If
 
-                result(i1 + 1) = iRole.ToString & separator & parsStr(0) & separator & CStr(iRole + 1).ToString & separator & parsStr(1) & separator & "Process" & separator & getStarTimeAndDuration(parsStr(0))
+                result(i1 + 1) = iRole.ToString & separator & parsStr(0) & separator & CStr(iRole + 1).ToString & separator & parsStr(1) & separator & "Process" & separator & getDuration(parsStr(0))
                 ' предварительное решение вопроса заполнения поля StepTipe включением неормального определения этого типа process,decision,document...
                 ' поправляем указатели шага - Decision в файле FlowLog_3_Page_(1 of 1).csv
                 If (result(i1 + 1).IndexOf(" StartIf ") > 0) Then result(i1 + 1) = result(i1 + 1).Replace(separator & "Process", separator & "Decision")
@@ -1102,7 +1102,7 @@ Public Class FixIt
         End Try
     End Function
 
-    Private Function getStarTimeAndDuration(ByVal input As String) As String
+    Private Function getDuration(ByVal input As String) As String
         Try
             ' Turns "Продолжительность - 1 сек. 300 мсек." into "1,300" and "0 сек. 0 мсек." into
             ' "0". The last replace also turns "10,0" into "10".
