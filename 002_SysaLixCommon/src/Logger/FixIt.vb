@@ -1052,7 +1052,7 @@ Public Class FixIt
     Private Function CreateProcess(ByVal arrList() As String, Optional ByVal separator As String = "</xls/>") As String()
         'XLS separator
         Dim i1 As Short
-        Dim iRole As Short = 1
+        Dim iStep As Short = 1
         Try
             Dim strCaption As String = "Step" & "</xls/>" & "Task" & "</xls/>" & "Next Step" & "</xls/>" & _
               "Owner" & "</xls/>" & "Step Type" & "</xls/>" & "Duration (Days)" & "</xls/>" & _
@@ -1074,15 +1074,15 @@ Public Class FixIt
                 ' is always the following number, while rows keep the input index, so blank input
                 ' lines leave Nothing rows.
                 If i1 = 0 Or i1 = arrList.GetUpperBound(0) - 1 Then
-                    result(i1 + 1) = iRole.ToString & separator & parsStr(0) & separator & CStr(iRole + 1).ToString & separator & parsStr(1) & separator & "End" & separator & getDuration(parsStr(0))
+                    result(i1 + 1) = iStep.ToString & separator & parsStr(0) & separator & CStr(iStep + 1).ToString & separator & parsStr(1) & separator & "End" & separator & getDuration(parsStr(0))
                     For i2 = 2 To parsStr.GetUpperBound(0)
                         result(i1 + 1) &= separator & parsStr(i2)
                     Next
-                    iRole += 1
+                    iStep += 1
                     Continue For
                 End If
 
-                result(i1 + 1) = iRole.ToString & separator & parsStr(0) & separator & CStr(iRole + 1).ToString & separator & parsStr(1) & separator & "Process" & separator & getDuration(parsStr(0))
+                result(i1 + 1) = iStep.ToString & separator & parsStr(0) & separator & CStr(iStep + 1).ToString & separator & parsStr(1) & separator & "Process" & separator & getDuration(parsStr(0))
                 ' предварительное решение вопроса заполнения поля StepTipe включением неормального определения этого типа process,decision,document...
                 ' поправляем указатели шага - Decision в файле FlowLog_3_Page_(1 of 1).csv
                 If (result(i1 + 1).IndexOf(" StartIf ") > 0) Then result(i1 + 1) = result(i1 + 1).Replace(separator & "Process", separator & "Decision")
@@ -1091,7 +1091,7 @@ Public Class FixIt
                 For i2 = 2 To parsStr.GetUpperBound(0)
                     result(i1 + 1) &= separator & parsStr(i2)
                 Next
-                iRole += 1
+                iStep += 1
             Next
             Return result
         Catch globError As Exception
