@@ -800,7 +800,7 @@ Public Class FixIt
                 Catch
                 End Try
                 For i2 As Byte = 5 To strArr.GetUpperBound(0)
-                    arrList(i1) &= m_separator & CStr(strArr(i2))
+                    arrList(i1) &= m_separator & strArr(i2)
                 Next
 
             End If
@@ -829,7 +829,7 @@ Public Class FixIt
                         arr(1) = arr(1).Trim
                         arrProcess(i1) = ""
                         For i2 As Short = 0 To arr.GetUpperBound(0)
-                            arrProcess(i1) &= CStr(arr(i2)) & separator
+                            arrProcess(i1) &= arr(i2) & separator
                         Next
                     End If
                 End If
@@ -944,14 +944,14 @@ Public Class FixIt
                                 ' Rewritten lines no longer hold the separator directly before
                                 ' Start or Stop, so later passes, EditLineWithOneStart included,
                                 ' leave them alone.
-                                arrList(i2) = tempArr(0) & " - Start = " & tempArr(2) & separator & getProcessName(CStr(arrList(i1))) & strColor
+                                arrList(i2) = tempArr(0) & " - Start = " & tempArr(2) & separator & getProcessName(arrList(i1)) & strColor
                                 For j As Byte = 5 To tempArr.GetUpperBound(0)
                                     arrList(i2) &= m_separator & tempArr(j)
                                 Next
 
                                 ' покрутились добавили.
                                 arrList(i1) = tempArrCMETE(0) & " - " & tempArrCMETE(1) & " " & tempArrCMETE(2) & " Продолжительность - " & duratS.ToString & " сек. " & duratM.ToString & _
-                                  " мсек." & separator & getProcessName(CStr(arrList(i1))) & strColor
+                                  " мсек." & separator & getProcessName(arrList(i1)) & strColor
                                 For j As Byte = 5 To tempArrCMETE.GetUpperBound(0)
                                     arrList(i1) &= m_separator & tempArrCMETE(j)
                                 Next
@@ -1074,7 +1074,7 @@ Public Class FixIt
                 ' is always the following number, while rows keep the input index, so blank input
                 ' lines leave Nothing rows.
                 If i1 = 0 Or i1 = arrList.GetUpperBound(0) - 1 Then
-                    result(i1 + 1) = iStep.ToString & separator & parsStr(0) & separator & CStr(iStep + 1).ToString & separator & parsStr(1) & separator & "End" & separator & getDuration(parsStr(0))
+                    result(i1 + 1) = iStep.ToString & separator & parsStr(0) & separator & CStr(iStep + 1) & separator & parsStr(1) & separator & "End" & separator & getDuration(parsStr(0))
                     For i2 = 2 To parsStr.GetUpperBound(0)
                         result(i1 + 1) &= separator & parsStr(i2)
                     Next
@@ -1082,7 +1082,7 @@ Public Class FixIt
                     Continue For
                 End If
 
-                result(i1 + 1) = iStep.ToString & separator & parsStr(0) & separator & CStr(iStep + 1).ToString & separator & parsStr(1) & separator & "Process" & separator & getDuration(parsStr(0))
+                result(i1 + 1) = iStep.ToString & separator & parsStr(0) & separator & CStr(iStep + 1) & separator & parsStr(1) & separator & "Process" & separator & getDuration(parsStr(0))
                 ' предварительное решение вопроса заполнения поля StepTipe включением неормального определения этого типа process,decision,document...
                 ' поправляем указатели шага - Decision в файле FlowLog_3_Page_(1 of 1).csv
                 If (result(i1 + 1).IndexOf(" StartIf ") > 0) Then result(i1 + 1) = result(i1 + 1).Replace(separator & "Process", separator & "Decision")
@@ -1109,7 +1109,7 @@ Public Class FixIt
             If input.IndexOf("Продолжительность - ") >= 0 Then
                 input = input.Substring(input.IndexOf("Продолжительность - ") + "Продолжительность - ".Length)
                 input = input.Substring(0, input.IndexOf(" мсек.") + " мсек.".Length)
-                Return CStr(input.Replace(" сек. ", ",").Replace(" мсек.", "").Replace("0,0", "0"))
+                Return input.Replace(" сек. ", ",").Replace(" мсек.", "").Replace("0,0", "0")
             Else
                 Return CStr(0)
             End If
