@@ -641,7 +641,6 @@ Public Class FixIt
             theWriter.BaseStream.Seek(0, System.IO.SeekOrigin.End)
 
             message = Helper.Strings.Trim(message, m_separator)
-            Dim ch As Char = CChar(m_separator)
             Dim strArr() As String = {""}
             Helper.Strings.Split(message, m_separator, strArr, -1, "")
             ' A message without the separator is dropped; Finally still closes the writer.
