@@ -916,14 +916,14 @@ Public Class FixIt
 
                 ' если я не ошибаюсь, то это сборка, как исходного, так и вызываемого процесса.
                 If parsStr.IndexOf(separator & "Stop") > 0 Then
-                    Dim tempArrCMETE() As String = {""}
-                    Helper.Strings.Split(parsStr, separator, tempArrCMETE, -1, "")
+                    Dim stopArr() As String = {""}
+                    Helper.Strings.Split(parsStr, separator, stopArr, -1, "")
                     For i2 = i1 - 1 To 0 Step -1
                         Dim parsVsp1 As String = arrList(i2)
                         If parsVsp1.IndexOf(separator & "Start") > 0 Then
                             Dim tempArr() As String = {""}
                             Helper.Strings.Split(parsVsp1, separator, tempArr, -1, "")
-                            If tempArr(0) = tempArrCMETE(0) Then
+                            If tempArr(0) = stopArr(0) Then
 
                                 ' сами начала и концы.
                                 ' считаем duration
@@ -932,13 +932,13 @@ Public Class FixIt
 
                                 ' Same borrow rule as findPairAndGlue: start 100 s 900 ms and stop
                                 ' 102 s 200 ms give 1 s and 300 ms.
-                                Dim duratS As Short = CShort((Val(tempArrCMETE(3)) - Val(tempArr(3))))
+                                Dim duratS As Short = CShort((Val(stopArr(3)) - Val(tempArr(3))))
                                 Dim duratM As Short
-                                If Val(tempArr(4)) > Val(tempArrCMETE(4)) Then
+                                If Val(tempArr(4)) > Val(stopArr(4)) Then
                                     duratS -= 1
-                                    duratM = CShort((1000 + Val(tempArrCMETE(4)) - Val(tempArr(4))))
+                                    duratM = CShort((1000 + Val(stopArr(4)) - Val(tempArr(4))))
                                 Else
-                                    duratM = CShort((Val(tempArrCMETE(4)) - Val(tempArr(4))))
+                                    duratM = CShort((Val(stopArr(4)) - Val(tempArr(4))))
                                 End If
                                 ' Rewritten lines no longer hold the separator directly before
                                 ' Start or Stop, so later passes, EditLineWithOneStart included,
@@ -949,10 +949,10 @@ Public Class FixIt
                                 Next
 
                                 ' покрутились добавили.
-                                arrList(i1) = tempArrCMETE(0) & " - " & tempArrCMETE(1) & " " & tempArrCMETE(2) & " Продолжительность - " & duratS.ToString & " сек. " & duratM.ToString & _
+                                arrList(i1) = stopArr(0) & " - " & stopArr(1) & " " & stopArr(2) & " Продолжительность - " & duratS.ToString & " сек. " & duratM.ToString & _
                                   " мсек." & separator & getProcessName(arrList(i1)) & strColor
-                                For j As Byte = 5 To tempArrCMETE.GetUpperBound(0)
-                                    arrList(i1) &= m_separator & tempArrCMETE(j)
+                                For j As Byte = 5 To stopArr.GetUpperBound(0)
+                                    arrList(i1) &= m_separator & stopArr(j)
                                 Next
                                 Exit For
                             End If
