@@ -1015,25 +1015,25 @@ Public Class FixIt
         Dim arrColumn() As String = {""}
         Try
             ' A closed child line is merged into the nearest earlier line containing its field 3:
-            ' the child's duration is appended to that line's field 2 after a comma, the child
-            ' line is blanked, and lines between them that name the child's owner get the parent's
-            ' owner instead.
+            ' the child's next step is appended to that line's field 2 after a comma, the child
+            ' line is blanked, and lines between them that name the child's step get the parent's
+            ' step instead.
             For i1 = 0 To arrList.GetUpperBound(0) - 1
                 Dim parsStr As String = arrList(i1)
                 ' IndexOf <= 1 also rejects a match at position 0 or 1, not only a missing one.
                 If parsStr Is Nothing OrElse parsStr.IndexOf("- Stop") <= 1 OrElse parsStr.IndexOf("Продолжительность - ") <= 1 Then Continue For
                 Helper.Strings.Split(arrList(i1), separator, arrColumn, -1, "")
-                Dim prevSumCMUM As String = arrColumn(3)
+                Dim childOwner As String = arrColumn(3)
                 For i2 = i1 - 1 To 0 Step -1
-                    If arrList(i2) Is Nothing OrElse arrList(i2).IndexOf(prevSumCMUM) <= 1 Then Continue For
-                    Dim roleOwner As String = arrColumn(0)
-                    Dim duration As String = arrColumn(2)
+                    If arrList(i2) Is Nothing OrElse arrList(i2).IndexOf(childOwner) <= 1 Then Continue For
+                    Dim childStep As String = arrColumn(0)
+                    Dim childNextStep As String = arrColumn(2)
                     Helper.Strings.Split(arrList(i2), separator, arrColumn, -1, "")
-                    Dim currSumCMUM As String = arrColumn(2)
+                    Dim parentNextStep As String = arrColumn(2)
                     arrList(i1) = ""
-                    arrList(i2) = arrList(i2).Replace(separator & currSumCMUM & separator, separator & currSumCMUM & "," & duration & separator)
+                    arrList(i2) = arrList(i2).Replace(separator & parentNextStep & separator, separator & parentNextStep & "," & childNextStep & separator)
                     For i3 = i2 + 1 To i1 - 1
-                        If arrList(i3) IsNot Nothing Then arrList(i3) = arrList(i3).Replace(separator & roleOwner & separator, separator & arrColumn(0) & separator)
+                        If arrList(i3) IsNot Nothing Then arrList(i3) = arrList(i3).Replace(separator & childStep & separator, separator & arrColumn(0) & separator)
                     Next
                     Exit For
                 Next
