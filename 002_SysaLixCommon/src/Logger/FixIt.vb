@@ -973,7 +973,7 @@ Public Class FixIt
 
         Try
             ' For each line with a duration, later duration lines of the same process that are not
-            ' Stop lines are folded in: their duration is added after a comma to field 2, they are
+            ' Stop lines are folded in: their next step is added after a comma to field 2, they are
             ' blanked, and the nearest earlier line naming them in a field is renamed to this
             ' line's first field.
             For i1 As Short = 0 To arrList.GetUpperBound(0) - 1
@@ -987,15 +987,15 @@ Public Class FixIt
                     If parsVsp Is Nothing OrElse parsVsp.IndexOf("Продолжительность ") <= 0 OrElse parsVsp.IndexOf(processName) <= 0 OrElse parsVsp.IndexOf("Stop") <> -1 Then Continue For
                     Dim strArr2() As String = {""}
                     Helper.Strings.Split(arrList(i2), separator, strArr2, -1, "")
-                    Dim duration As String = strArr2(2)
-                    Dim processName2 As String = strArr2(0)
+                    Dim laterNextStep As String = strArr2(2)
+                    Dim laterStep As String = strArr2(0)
                     Helper.Strings.Split(arrList(i1), separator, strArr1, -1, "")
                     arrList(i2) = ""
                     ' Only fields 0 to 4 are kept in the merged line.
-                    arrList(i1) = strArr1(0) & separator & strArr1(1) & separator & strArr1(2) & "," & duration & separator & strArr1(3) & separator & strArr1(4)
+                    arrList(i1) = strArr1(0) & separator & strArr1(1) & separator & strArr1(2) & "," & laterNextStep & separator & strArr1(3) & separator & strArr1(4)
                     For i3 As Short = i2 - 1 To 0 Step -1
-                        If arrList(i3) Is Nothing OrElse arrList(i3) = "" OrElse arrList(i3).IndexOf(separator & processName2 & separator) <= 0 Then Continue For
-                        arrList(i3) = arrList(i3).Replace(separator & processName2 & separator, separator & strArr1(0) & separator)
+                        If arrList(i3) Is Nothing OrElse arrList(i3) = "" OrElse arrList(i3).IndexOf(separator & laterStep & separator) <= 0 Then Continue For
+                        arrList(i3) = arrList(i3).Replace(separator & laterStep & separator, separator & strArr1(0) & separator)
                         Exit For
                     Next
                 Next
