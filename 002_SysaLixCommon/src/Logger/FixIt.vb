@@ -381,16 +381,16 @@ Public Class FixIt
             ' has 1 parameter. Format - bool. True write items to RSSFile.
             ' 
             ' параметры
-            Dim begcr As Char = Microsoft.VisualBasic.ControlChars.Cr
-            Dim begch As Char = Microsoft.VisualBasic.ControlChars.Lf
-            Dim postfix As String = begcr & begch
+            Dim cr As Char = Microsoft.VisualBasic.ControlChars.Cr
+            Dim lf As Char = Microsoft.VisualBasic.ControlChars.Lf
+            Dim postfix As String = cr & lf
             message = message & postfix
             Try
                 Dim r1 As New XML.Rss(GetValueFromAppConfig("RssFileNamer"), GetValueFromAppConfig("RSSfeedTitle"), GetValueFromAppConfig("RSSfeedLink"), GetValueFromAppConfig("RSSfeedDescription"))
                 Dim it As XML.RssItem = r1.AddItem(GetValueFromAppConfig("RSSitemTitle") & " " & messageType.ToString(), GetValueFromAppConfig("RSSitemLink"), False)
                 ' Every CR LF pair, including the one added above, becomes <br>, so the item text
                 ' ends with <br>.
-                it.Description = DateTime.Now.ToLongDateString & " " & DateTime.Now.ToLongTimeString & " user: " & FilesAndDir.GetEnvironmentInfo("USERNAME", "") & "<br>" & message.Replace(begcr & begch, "<br>")
+                it.Description = DateTime.Now.ToLongDateString & " " & DateTime.Now.ToLongTimeString & " user: " & FilesAndDir.GetEnvironmentInfo("USERNAME", "") & "<br>" & message.Replace(cr & lf, "<br>")
                 it.Author = GetValueFromAppConfig("RSSAuthor")
                 it.PubDate = (System.DateTime.Now.ToUniversalTime()).ToString
                 it.Guid = ""
@@ -710,19 +710,19 @@ Public Class FixIt
 
     ' write capture to jpg file
     Public Shared Sub WriteCapture(ByVal pathCapture As String)
-        Dim settingLog As New Draw.Picture
+        Dim captureForm As New Draw.Picture
         Try
             Dim dir As String = System.IO.Path.GetDirectoryName(pathCapture)
             FilesAndDir.CreateDir(dir, "")
-            settingLog.fileName = pathCapture
-            settingLog.Show()
+            captureForm.fileName = pathCapture
+            captureForm.Show()
         Catch globError As Exception
             Throw New Exception("Ошибка в WriteCapture (Записывает изображение активного окна в файл.)" & vbCrLf & _
               "данные в момент ошибки" & vbCrLf & _
               "pathCapture(Файл, куда будет записано изобраение в формате Jpeg) = " & pathCapture.ToString & vbCrLf & _
               vbCrLf & vbCrLf & FixIt.ErrorDetails(globError))
         Finally
-            settingLog = Nothing
+            captureForm = Nothing
         End Try
     End Sub
 
