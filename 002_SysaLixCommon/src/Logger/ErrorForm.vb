@@ -55,7 +55,7 @@ Public Class ErrorForm
         Wrapper.ProjectFile = psOldConfigFile
     End Sub
 
-    Private Sub m_closeButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
+    Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
         Dispose()
         Me.Close()
     End Sub
