@@ -138,7 +138,7 @@ Public Class ErrorForm
         ' layout. This keeps the stack box hidden until it is expanded.
         meMinHeight = CShort(txtStackTrace.Location.Y + 40)
 
-        Me.Height = CInt(meMinHeight)
+        Me.Height = meMinHeight
 
         prepareHelp()
         TopMost = True
