@@ -45,15 +45,15 @@ Public Class ColorConversion
         ' Uses the same padding as RgbToHex, with alpha first: a=128, r=255, g=0, b=0 gives
         ' "#80FF0000". Unlike RgbToHex, an error here returns an empty string instead of throwing.
         Try
-            Dim sTempA As String
-            If (a < 16) Then sTempA = 0 & Hex(a) Else sTempA = Hex(a)
+            Dim resultA As String
+            If (a < 16) Then resultA = 0 & Hex(a) Else resultA = Hex(a)
             Dim resultR As String
             If (r < 16) Then resultR = 0 & Hex(r) Else resultR = Hex(r)
             Dim resultG As String
             If (g < 16) Then resultG = 0 & Hex(g) Else resultG = Hex(g)
             Dim resultB As String
             If (b < 16) Then resultB = 0 & Hex(b) Else resultB = Hex(b)
-            ARgbToHex = "#" & sTempA & resultR & resultG & resultB
+            ARgbToHex = "#" & resultA & resultR & resultG & resultB
         Catch ex As Exception
             ARgbToHex = ""
         End Try
