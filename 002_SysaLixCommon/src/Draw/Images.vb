@@ -217,8 +217,8 @@ Public Class Images
         ' A JpegQuality that is not numeric throws here, outside the Try below.
         byQuality = CType(JpegQuality, Integer)
         'Supplies information about the available image encoders
-        Dim sThumb As Imaging.ImageCodecInfo()
-        sThumb = ImageCodecInfo.GetImageEncoders
+        Dim encoders As Imaging.ImageCodecInfo()
+        encoders = ImageCodecInfo.GetImageEncoders
         'Specifies the file format for saving an image
         Dim ImageF As Imaging.ImageFormat
         ' Matching is case sensitive, and any unknown name falls back to JPEG.
@@ -256,7 +256,7 @@ Public Class Images
                     With .Image
                         ImageParams.Param(0) = EncoderThumb
                         Using thumb As Image = .GetThumbnailImage(ThumbNailWidth, ThumbNailHeight, Nothing, Nothing)
-                            thumb.Save(sFile, sThumb(Constants.ImageType.Jpeg), ImageParams)
+                            thumb.Save(sFile, encoders(Constants.ImageType.Jpeg), ImageParams)
                         End Using
                     End With
                 End With
