@@ -76,13 +76,13 @@ Namespace Api
     Public Function GetDosPath(ByVal longPath As String) As String
       Dim strShortPath As String
       Dim lBufSize As Integer
-      Dim charchars As Char
+      Dim nullChar As Char
       ' The buffer holds the input length plus one character for the terminating null. Len returns
       ' 0 for Nothing, so sizing the buffer before the null check does not throw.
       lBufSize = Len(longPath) + 1 ' выделяем память
-      ' charchars is never assigned, so it is Chr(0) and the buffer starts as all nulls. StripPath
+      ' nullChar is never assigned, so it is Chr(0) and the buffer starts as all nulls. StripPath
       ' relies on this to find where the returned name ends.
-      strShortPath = New String(charchars, lBufSize)
+      strShortPath = New String(nullChar, lBufSize)
       If longPath Is Nothing OrElse longPath = "" Then
         '*** ошибка
         Return longPath
@@ -109,11 +109,11 @@ Namespace Api
 
     '*** возвращает строку до первого нулевого символа
     Private Function StripPath(ByVal mString As String) As String
-      ' Slash is never assigned, so it is Chr(0) and the result is the text before the first null.
+      ' nullChar is never assigned, so it is Chr(0) and the result is the text before the first null.
       ' With no null present, IndexOf returns -1 and Remove throws.
       Dim strLength As Integer, k As Integer
-      Dim Slash As Char
-      strLength = mString.IndexOf(Slash)
+      Dim nullChar As Char
+      strLength = mString.IndexOf(nullChar)
       k = mString.Length - strLength
       StripPath = mString.Remove(strLength, k)
     End Function
