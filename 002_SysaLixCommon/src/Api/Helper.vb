@@ -299,7 +299,7 @@ Namespace Api
     ''' <summary>
     ''' The second argument carries the window text passed by retHndW.
     ''' </summary>
-    Private Sub FindWnds(ByVal hwnd As IntPtr, ByVal className As String)
+    Private Sub FindWnds(ByVal hwnd As IntPtr, ByVal message As String)
       HwndWindow = hwnd
       WindowText = GetWindowText(hwnd)
     End Sub
