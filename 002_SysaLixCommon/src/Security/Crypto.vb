@@ -193,8 +193,8 @@ Public Class Crypto
 
 
             Dim bytesToHash() As Byte = uEncode.GetBytes(source)
-            Dim shasha As New SHA1CryptoServiceProvider
-            Dim hashedValue As String = Convert.ToBase64String(shasha.ComputeHash(bytesToHash))
+            Dim sha As New SHA1CryptoServiceProvider
+            Dim hashedValue As String = Convert.ToBase64String(sha.ComputeHash(bytesToHash))
             Return hashedValue.ToString
         Catch ex As Exception
             Dim mName As String = Reflection.MethodBase.GetCurrentMethod().Name
