@@ -38,7 +38,7 @@ Public Class Crypto
                 ' characters; without padding, 0x0A would become "a".
                 retval += b.ToString("x2")
             Next
-            Return retval.ToString
+            Return retval
         Catch ex As Exception
             Throw New Exception("Ошибка в Crypto.MD5 (Получить hash MD5 от строки)" & vbNewLine & _
     "данные в момент ошибки" & vbNewLine & "input( Входная строка ) = " & _
@@ -195,7 +195,7 @@ Public Class Crypto
             Dim bytesToHash() As Byte = uEncode.GetBytes(source)
             Dim sha As New SHA1CryptoServiceProvider
             Dim hashedValue As String = Convert.ToBase64String(sha.ComputeHash(bytesToHash))
-            Return hashedValue.ToString
+            Return hashedValue
         Catch ex As Exception
             Dim mName As String = Reflection.MethodBase.GetCurrentMethod().Name
             Throw New Exception(Strings.ErrorIn & mName & " " & Strings.TTCreateHash & vbNewLine & _
