@@ -3,7 +3,7 @@ Namespace Encryption
 ''' Friend Shared texts, readable only inside this assembly and without an instance.
 ''' </summary>
 Public Class Errors
-    Friend Shared h As String = "Ошибка! "
+    Friend Shared ErrorText As String = "Ошибка! "
     Friend Shared DataErrors As String = "Ошибка в данных! "
     Friend Shared Encrypt_1 As String = "ваше_описание_ошибки"
     Friend Shared CreateKeyPair_1 As String = "ваше_описание_ошибки"
