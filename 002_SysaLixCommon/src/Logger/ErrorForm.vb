@@ -55,7 +55,7 @@ Public Class ErrorForm
         Wrapper.ProjectFile = psOldConfigFile
     End Sub
 
-    Private Sub m_closeButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
+    Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
         Dispose()
         Me.Close()
     End Sub
@@ -138,7 +138,7 @@ Public Class ErrorForm
         ' layout. This keeps the stack box hidden until it is expanded.
         meMinHeight = CShort(txtStackTrace.Location.Y + 40)
 
-        Me.Height = CInt(meMinHeight)
+        Me.Height = meMinHeight
 
         prepareHelp()
         TopMost = True

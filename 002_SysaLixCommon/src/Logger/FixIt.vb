@@ -381,16 +381,16 @@ Public Class FixIt
             ' has 1 parameter. Format - bool. True write items to RSSFile.
             ' 
             ' параметры
-            Dim begcr As Char = Microsoft.VisualBasic.ControlChars.Cr
-            Dim begch As Char = Microsoft.VisualBasic.ControlChars.Lf
-            Dim postfix As String = begcr & begch
+            Dim cr As Char = Microsoft.VisualBasic.ControlChars.Cr
+            Dim lf As Char = Microsoft.VisualBasic.ControlChars.Lf
+            Dim postfix As String = cr & lf
             message = message & postfix
             Try
                 Dim r1 As New XML.Rss(GetValueFromAppConfig("RssFileNamer"), GetValueFromAppConfig("RSSfeedTitle"), GetValueFromAppConfig("RSSfeedLink"), GetValueFromAppConfig("RSSfeedDescription"))
                 Dim it As XML.RssItem = r1.AddItem(GetValueFromAppConfig("RSSitemTitle") & " " & messageType.ToString(), GetValueFromAppConfig("RSSitemLink"), False)
                 ' Every CR LF pair, including the one added above, becomes <br>, so the item text
                 ' ends with <br>.
-                it.Description = DateTime.Now.ToLongDateString & " " & DateTime.Now.ToLongTimeString & " user: " & FilesAndDir.GetEnvironmentInfo("USERNAME", "") & "<br>" & message.Replace(begcr & begch, "<br>")
+                it.Description = DateTime.Now.ToLongDateString & " " & DateTime.Now.ToLongTimeString & " user: " & FilesAndDir.GetEnvironmentInfo("USERNAME", "") & "<br>" & message.Replace(cr & lf, "<br>")
                 it.Author = GetValueFromAppConfig("RSSAuthor")
                 it.PubDate = (System.DateTime.Now.ToUniversalTime()).ToString
                 it.Guid = ""
@@ -532,12 +532,12 @@ Public Class FixIt
         Try
             If Not System.IO.File.Exists(appConfigFile) Then Return Nothing
 
-            Dim appshettings As New SysaLix.Common.XML.AppSettings(appConfigFile, True, "", "appSettings")
-            If Not appshettings.KeyExists(key) Then Return Nothing
+            Dim settings As New SysaLix.Common.XML.AppSettings(appConfigFile, True, "", "appSettings")
+            If Not settings.KeyExists(key) Then Return Nothing
 
-            GetValueFromAppConfig = appshettings.GetValue(key)
-            appshettings.Dispose()
-            appshettings = Nothing
+            GetValueFromAppConfig = settings.GetValue(key)
+            settings.Dispose()
+            settings = Nothing
         Catch
             GetValueFromAppConfig = ""
         End Try
@@ -545,9 +545,9 @@ Public Class FixIt
 
     Private Function SaveValueToAppConfig(ByVal key As String, ByVal value As String, Optional ByVal type As String = "String", Optional ByVal description As String = "") As Boolean
         Try
-            Dim appshettings As New SysaLix.Common.XML.AppSettings(appConfigFile, True, "", "appSettings")
-            appshettings.Add(key, value, type, description)
-            appshettings.Dispose()
+            Dim settings As New SysaLix.Common.XML.AppSettings(appConfigFile, True, "", "appSettings")
+            settings.Add(key, value, type, description)
+            settings.Dispose()
         Catch glex As Exception
             Throw New Exception(FixIt.ErrorDetails(glex))
         End Try
@@ -641,7 +641,6 @@ Public Class FixIt
             theWriter.BaseStream.Seek(0, System.IO.SeekOrigin.End)
 
             message = Helper.Strings.Trim(message, m_separator)
-            Dim ch As Char = CChar(m_separator)
             Dim strArr() As String = {""}
             Helper.Strings.Split(message, m_separator, strArr, -1, "")
             ' A message without the separator is dropped; Finally still closes the writer.
@@ -711,19 +710,19 @@ Public Class FixIt
 
     ' write capture to jpg file
     Public Shared Sub WriteCapture(ByVal pathCapture As String)
-        Dim settingLog As New Draw.Picture
+        Dim captureForm As New Draw.Picture
         Try
             Dim dir As String = System.IO.Path.GetDirectoryName(pathCapture)
             FilesAndDir.CreateDir(dir, "")
-            settingLog.fileName = pathCapture
-            settingLog.Show()
+            captureForm.fileName = pathCapture
+            captureForm.Show()
         Catch globError As Exception
             Throw New Exception("Ошибка в WriteCapture (Записывает изображение активного окна в файл.)" & vbCrLf & _
               "данные в момент ошибки" & vbCrLf & _
               "pathCapture(Файл, куда будет записано изобраение в формате Jpeg) = " & pathCapture.ToString & vbCrLf & _
               vbCrLf & vbCrLf & FixIt.ErrorDetails(globError))
         Finally
-            settingLog = Nothing
+            captureForm = Nothing
         End Try
     End Sub
 
@@ -766,7 +765,7 @@ Public Class FixIt
                         End If
                         arrList(i2) = ""
                         ' The rewritten line uses m_separator, not the separator argument, and the
-                        ' white colour "(255,255,255)"; getStarTimeAndDuration later reads the
+                        ' white colour "(255,255,255)"; getDuration later reads the
                         ' "Продолжительность - ..." text back.
                         arrList(i1) = temp(0) & " - Start = " & "Продолжительность - " & temp(3) & " сек. " & temp(4) & " мсек." & m_separator & getProcessName(temp(0)) & "(255,255,255)"
                         For j As Byte = 5 To temp.GetUpperBound(0)
@@ -800,7 +799,7 @@ Public Class FixIt
                 Catch
                 End Try
                 For i2 As Byte = 5 To strArr.GetUpperBound(0)
-                    arrList(i1) &= m_separator & CStr(strArr(i2))
+                    arrList(i1) &= m_separator & strArr(i2)
                 Next
 
             End If
@@ -829,7 +828,7 @@ Public Class FixIt
                         arr(1) = arr(1).Trim
                         arrProcess(i1) = ""
                         For i2 As Short = 0 To arr.GetUpperBound(0)
-                            arrProcess(i1) &= CStr(arr(i2)) & separator
+                            arrProcess(i1) &= arr(i2) & separator
                         Next
                     End If
                 End If
@@ -917,14 +916,14 @@ Public Class FixIt
 
                 ' если я не ошибаюсь, то это сборка, как исходного, так и вызываемого процесса.
                 If parsStr.IndexOf(separator & "Stop") > 0 Then
-                    Dim tempArrCMETE() As String = {""}
-                    Helper.Strings.Split(parsStr, separator, tempArrCMETE, -1, "")
+                    Dim stopArr() As String = {""}
+                    Helper.Strings.Split(parsStr, separator, stopArr, -1, "")
                     For i2 = i1 - 1 To 0 Step -1
                         Dim parsVsp1 As String = arrList(i2)
                         If parsVsp1.IndexOf(separator & "Start") > 0 Then
                             Dim tempArr() As String = {""}
                             Helper.Strings.Split(parsVsp1, separator, tempArr, -1, "")
-                            If tempArr(0) = tempArrCMETE(0) Then
+                            If tempArr(0) = stopArr(0) Then
 
                                 ' сами начала и концы.
                                 ' считаем duration
@@ -933,27 +932,27 @@ Public Class FixIt
 
                                 ' Same borrow rule as findPairAndGlue: start 100 s 900 ms and stop
                                 ' 102 s 200 ms give 1 s and 300 ms.
-                                Dim duratS As Short = CShort((Val(tempArrCMETE(3)) - Val(tempArr(3))))
+                                Dim duratS As Short = CShort((Val(stopArr(3)) - Val(tempArr(3))))
                                 Dim duratM As Short
-                                If Val(tempArr(4)) > Val(tempArrCMETE(4)) Then
+                                If Val(tempArr(4)) > Val(stopArr(4)) Then
                                     duratS -= 1
-                                    duratM = CShort((1000 + Val(tempArrCMETE(4)) - Val(tempArr(4))))
+                                    duratM = CShort((1000 + Val(stopArr(4)) - Val(tempArr(4))))
                                 Else
-                                    duratM = CShort((Val(tempArrCMETE(4)) - Val(tempArr(4))))
+                                    duratM = CShort((Val(stopArr(4)) - Val(tempArr(4))))
                                 End If
                                 ' Rewritten lines no longer hold the separator directly before
                                 ' Start or Stop, so later passes, EditLineWithOneStart included,
                                 ' leave them alone.
-                                arrList(i2) = tempArr(0) & " - Start = " & tempArr(2) & separator & getProcessName(CStr(arrList(i1))) & strColor
+                                arrList(i2) = tempArr(0) & " - Start = " & tempArr(2) & separator & getProcessName(arrList(i1)) & strColor
                                 For j As Byte = 5 To tempArr.GetUpperBound(0)
                                     arrList(i2) &= m_separator & tempArr(j)
                                 Next
 
                                 ' покрутились добавили.
-                                arrList(i1) = tempArrCMETE(0) & " - " & tempArrCMETE(1) & " " & tempArrCMETE(2) & " Продолжительность - " & duratS.ToString & " сек. " & duratM.ToString & _
-                                  " мсек." & separator & getProcessName(CStr(arrList(i1))) & strColor
-                                For j As Byte = 5 To tempArrCMETE.GetUpperBound(0)
-                                    arrList(i1) &= m_separator & tempArrCMETE(j)
+                                arrList(i1) = stopArr(0) & " - " & stopArr(1) & " " & stopArr(2) & " Продолжительность - " & duratS.ToString & " сек. " & duratM.ToString & _
+                                  " мсек." & separator & getProcessName(arrList(i1)) & strColor
+                                For j As Byte = 5 To stopArr.GetUpperBound(0)
+                                    arrList(i1) &= m_separator & stopArr(j)
                                 Next
                                 Exit For
                             End If
@@ -974,7 +973,7 @@ Public Class FixIt
 
         Try
             ' For each line with a duration, later duration lines of the same process that are not
-            ' Stop lines are folded in: their duration is added after a comma to field 2, they are
+            ' Stop lines are folded in: their next step is added after a comma to field 2, they are
             ' blanked, and the nearest earlier line naming them in a field is renamed to this
             ' line's first field.
             For i1 As Short = 0 To arrList.GetUpperBound(0) - 1
@@ -988,15 +987,15 @@ Public Class FixIt
                     If parsVsp Is Nothing OrElse parsVsp.IndexOf("Продолжительность ") <= 0 OrElse parsVsp.IndexOf(processName) <= 0 OrElse parsVsp.IndexOf("Stop") <> -1 Then Continue For
                     Dim strArr2() As String = {""}
                     Helper.Strings.Split(arrList(i2), separator, strArr2, -1, "")
-                    Dim duration As String = strArr2(2)
-                    Dim processName2 As String = strArr2(0)
+                    Dim laterNextStep As String = strArr2(2)
+                    Dim laterStep As String = strArr2(0)
                     Helper.Strings.Split(arrList(i1), separator, strArr1, -1, "")
                     arrList(i2) = ""
                     ' Only fields 0 to 4 are kept in the merged line.
-                    arrList(i1) = strArr1(0) & separator & strArr1(1) & separator & strArr1(2) & "," & duration & separator & strArr1(3) & separator & strArr1(4)
+                    arrList(i1) = strArr1(0) & separator & strArr1(1) & separator & strArr1(2) & "," & laterNextStep & separator & strArr1(3) & separator & strArr1(4)
                     For i3 As Short = i2 - 1 To 0 Step -1
-                        If arrList(i3) Is Nothing OrElse arrList(i3) = "" OrElse arrList(i3).IndexOf(separator & processName2 & separator) <= 0 Then Continue For
-                        arrList(i3) = arrList(i3).Replace(separator & processName2 & separator, separator & strArr1(0) & separator)
+                        If arrList(i3) Is Nothing OrElse arrList(i3) = "" OrElse arrList(i3).IndexOf(separator & laterStep & separator) <= 0 Then Continue For
+                        arrList(i3) = arrList(i3).Replace(separator & laterStep & separator, separator & strArr1(0) & separator)
                         Exit For
                     Next
                 Next
@@ -1016,25 +1015,25 @@ Public Class FixIt
         Dim arrColumn() As String = {""}
         Try
             ' A closed child line is merged into the nearest earlier line containing its field 3:
-            ' the child's duration is appended to that line's field 2 after a comma, the child
-            ' line is blanked, and lines between them that name the child's owner get the parent's
-            ' owner instead.
+            ' the child's next step is appended to that line's field 2 after a comma, the child
+            ' line is blanked, and lines between them that name the child's step get the parent's
+            ' step instead.
             For i1 = 0 To arrList.GetUpperBound(0) - 1
                 Dim parsStr As String = arrList(i1)
                 ' IndexOf <= 1 also rejects a match at position 0 or 1, not only a missing one.
                 If parsStr Is Nothing OrElse parsStr.IndexOf("- Stop") <= 1 OrElse parsStr.IndexOf("Продолжительность - ") <= 1 Then Continue For
                 Helper.Strings.Split(arrList(i1), separator, arrColumn, -1, "")
-                Dim prevSumCMUM As String = arrColumn(3)
+                Dim childOwner As String = arrColumn(3)
                 For i2 = i1 - 1 To 0 Step -1
-                    If arrList(i2) Is Nothing OrElse arrList(i2).IndexOf(prevSumCMUM) <= 1 Then Continue For
-                    Dim roleOwner As String = arrColumn(0)
-                    Dim duration As String = arrColumn(2)
+                    If arrList(i2) Is Nothing OrElse arrList(i2).IndexOf(childOwner) <= 1 Then Continue For
+                    Dim childStep As String = arrColumn(0)
+                    Dim childNextStep As String = arrColumn(2)
                     Helper.Strings.Split(arrList(i2), separator, arrColumn, -1, "")
-                    Dim currSumCMUM As String = arrColumn(2)
+                    Dim parentNextStep As String = arrColumn(2)
                     arrList(i1) = ""
-                    arrList(i2) = arrList(i2).Replace(separator & currSumCMUM & separator, separator & currSumCMUM & "," & duration & separator)
+                    arrList(i2) = arrList(i2).Replace(separator & parentNextStep & separator, separator & parentNextStep & "," & childNextStep & separator)
                     For i3 = i2 + 1 To i1 - 1
-                        If arrList(i3) IsNot Nothing Then arrList(i3) = arrList(i3).Replace(separator & roleOwner & separator, separator & arrColumn(0) & separator)
+                        If arrList(i3) IsNot Nothing Then arrList(i3) = arrList(i3).Replace(separator & childStep & separator, separator & arrColumn(0) & separator)
                     Next
                     Exit For
                 Next
@@ -1052,7 +1051,7 @@ Public Class FixIt
     Private Function CreateProcess(ByVal arrList() As String, Optional ByVal separator As String = "</xls/>") As String()
         'XLS separator
         Dim i1 As Short
-        Dim iRole As Short = 1
+        Dim iStep As Short = 1
         Try
             Dim strCaption As String = "Step" & "</xls/>" & "Task" & "</xls/>" & "Next Step" & "</xls/>" & _
               "Owner" & "</xls/>" & "Step Type" & "</xls/>" & "Duration (Days)" & "</xls/>" & _
@@ -1074,15 +1073,15 @@ Public Class FixIt
                 ' is always the following number, while rows keep the input index, so blank input
                 ' lines leave Nothing rows.
                 If i1 = 0 Or i1 = arrList.GetUpperBound(0) - 1 Then
-                    result(i1 + 1) = iRole.ToString & separator & parsStr(0) & separator & CStr(iRole + 1).ToString & separator & parsStr(1) & separator & "End" & separator & getStarTimeAndDuration(parsStr(0))
+                    result(i1 + 1) = iStep.ToString & separator & parsStr(0) & separator & CStr(iStep + 1) & separator & parsStr(1) & separator & "End" & separator & getDuration(parsStr(0))
                     For i2 = 2 To parsStr.GetUpperBound(0)
                         result(i1 + 1) &= separator & parsStr(i2)
                     Next
-                    iRole += 1
+                    iStep += 1
                     Continue For
                 End If
 
-                result(i1 + 1) = iRole.ToString & separator & parsStr(0) & separator & CStr(iRole + 1).ToString & separator & parsStr(1) & separator & "Process" & separator & getStarTimeAndDuration(parsStr(0))
+                result(i1 + 1) = iStep.ToString & separator & parsStr(0) & separator & CStr(iStep + 1) & separator & parsStr(1) & separator & "Process" & separator & getDuration(parsStr(0))
                 ' предварительное решение вопроса заполнения поля StepTipe включением неормального определения этого типа process,decision,document...
                 ' поправляем указатели шага - Decision в файле FlowLog_3_Page_(1 of 1).csv
                 If (result(i1 + 1).IndexOf(" StartIf ") > 0) Then result(i1 + 1) = result(i1 + 1).Replace(separator & "Process", separator & "Decision")
@@ -1091,7 +1090,7 @@ Public Class FixIt
                 For i2 = 2 To parsStr.GetUpperBound(0)
                     result(i1 + 1) &= separator & parsStr(i2)
                 Next
-                iRole += 1
+                iStep += 1
             Next
             Return result
         Catch globError As Exception
@@ -1102,14 +1101,14 @@ Public Class FixIt
         End Try
     End Function
 
-    Private Function getStarTimeAndDuration(ByVal input As String) As String
+    Private Function getDuration(ByVal input As String) As String
         Try
             ' Turns "Продолжительность - 1 сек. 300 мсек." into "1,300" and "0 сек. 0 мсек." into
             ' "0". The last replace also turns "10,0" into "10".
             If input.IndexOf("Продолжительность - ") >= 0 Then
                 input = input.Substring(input.IndexOf("Продолжительность - ") + "Продолжительность - ".Length)
                 input = input.Substring(0, input.IndexOf(" мсек.") + " мсек.".Length)
-                Return CStr(input.Replace(" сек. ", ",").Replace(" мсек.", "").Replace("0,0", "0"))
+                Return input.Replace(" сек. ", ",").Replace(" мсек.", "").Replace("0,0", "0")
             Else
                 Return CStr(0)
             End If
