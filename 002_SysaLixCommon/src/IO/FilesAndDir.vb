@@ -88,9 +88,9 @@ Namespace IO
                             ' This branch does not use encoding. The StreamReader reads UTF-8
                             ' unless the data starts with a byte order mark.
                             Dim reader As StreamReader = New StreamReader(manifestResourceStream)
-                            Dim teamsDoc As New XmlDocument
-                            teamsDoc.LoadXml(reader.ReadToEnd())
-                            Return teamsDoc
+                            Dim xmlDoc As New XmlDocument
+                            xmlDoc.LoadXml(reader.ReadToEnd())
+                            Return xmlDoc
                         Case ".ico"
                             Return New Icon(manifestResourceStream)
                         Case ".bmp", ".gif", ".jpg", ".jpeg", ".exif", ".wmf", ".emf", ".png", ".tif", ".tiff"
@@ -325,15 +325,15 @@ Namespace IO
             Try
                 ' With isRecursive the files of the subfolders are examined too.
                 Dim listOfFiles() As String = System.IO.Directory.GetFiles(folderPath, "*", If(isRecursive, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly))
-                For zz As Integer = 0 To listOfFiles.GetUpperBound(0)
+                For i As Integer = 0 To listOfFiles.GetUpperBound(0)
                     ' The test runs on the file name without its extension, and an empty killMask
                     ' selects every file.
-                    If System.IO.Path.GetFileNameWithoutExtension(listOfFiles(zz)).IndexOf(killMask) <> -1 Then
+                    If System.IO.Path.GetFileNameWithoutExtension(listOfFiles(i)).IndexOf(killMask) <> -1 Then
                         ' Failures on single files are not reported; FileDelete's result is
                         ' dropped.
-                        FileDelete(listOfFiles(zz))
+                        FileDelete(listOfFiles(i))
                     End If
-                Next zz
+                Next i
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.KillTmpFiles (Удаляем все файлы в директории в имени которых встречается подстрока killMask)" & vbCrLf & _
                                     "данные в момент ошибки" & vbCrLf & _
@@ -744,13 +744,13 @@ Namespace IO
         ''' <param name="search">Что ищем в файле</param>
         ''' <remarks></remarks>
         Public Shared Function SearchInFile(ByVal fileName As String, ByVal search As String) As Boolean
-            Dim regbody As New RegexExp.FindReplace
+            Dim finder As New RegexExp.FindReplace
 
             Try
                 ' The text comes from the encoding-detecting FileToString; a missing file gives ""
                 ' to search.
-                regbody.TextToParse = FileToString(fileName)
-                If regbody.GetOneMatchByNumber(search, RegexExp.FindReplace.numberMatch.First, RegexExp.FindReplace.regexExpOptions.CMSWC) <> "" Then
+                finder.TextToParse = FileToString(fileName)
+                If finder.GetOneMatchByNumber(search, RegexExp.FindReplace.numberMatch.First, RegexExp.FindReplace.regexExpOptions.CMSWC) <> "" Then
                     Return True
                 End If
                 ' No match leaves the function at its default result, False.
@@ -762,7 +762,7 @@ Namespace IO
                                      "search( Что ищем в файле ) = " & search.ToString & vbCrLf + vbCrLf + vbCrLf + _
                                      Logger.FixIt.ErrorDetails(ex))
             Finally
-                regbody = Nothing
+                finder = Nothing
             End Try
         End Function
 
@@ -856,9 +856,9 @@ Namespace IO
                 ' encoding's preamble when it has one (3 bytes for UTF-8). Appending to a
                 ' non-empty file adds no second preamble. FileToString counts on this 3-byte
                 ' preamble when it compares lengths.
-                Dim buf As New StreamWriter(fileName, isAppend, encoding)
-                buf.Write(contents)
-                buf.Close()
+                Dim writer As New StreamWriter(fileName, isAppend, encoding)
+                writer.Write(contents)
+                writer.Close()
                 Return True
             Catch ex As Exception
                 errorBuffer = Logger.FixIt.ErrorDetails(ex)
@@ -1024,15 +1024,15 @@ Namespace IO
         End Function
 
         Public Shared Function MoveFileWithLock(ByVal sourceFileName As String, ByVal destinationFileName As String) As Boolean
-            Dim asciiFileStream As FileStream = Nothing
+            Dim sourceStream As FileStream = Nothing
             Try
                 ' ReadWrite access with the default FileShare.Read keeps other writers out while
                 ' the copy is made.
-                asciiFileStream = New FileStream(sourceFileName, FileMode.Open, FileAccess.ReadWrite)
+                sourceStream = New FileStream(sourceFileName, FileMode.Open, FileAccess.ReadWrite)
                 ' A failed copy returns its error text; the source then stays where it is.
-                If WriteStreamToFile(asciiFileStream, destinationFileName) <> "" Then Return False
+                If WriteStreamToFile(sourceStream, destinationFileName) <> "" Then Return False
                 ' The source must be closed before FileDelete can remove it.
-                asciiFileStream.Close()
+                sourceStream.Close()
                 ' If the source cannot be deleted, the copy is removed again so the file exists in
                 ' one place only.
                 If Not FileDelete(sourceFileName) Then
@@ -1043,8 +1043,8 @@ Namespace IO
             Catch
                 Return False
             Finally
-                If Not (asciiFileStream Is Nothing) Then
-                    asciiFileStream.Close()
+                If Not (sourceStream Is Nothing) Then
+                    sourceStream.Close()
                 End If
             End Try
         End Function
@@ -1212,8 +1212,8 @@ Namespace IO
             If Not (File.Exists(fileName)) Then Return 0
 
             Try
-                Dim reader As New FileInfo(fileName)
-                Return CLng((CULng(reader.Length.ToString)))
+                Dim info As New FileInfo(fileName)
+                Return CLng((CULng(info.Length.ToString)))
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.GetFileSize (Возвращаем размер файла)" & vbCrLf & _
                                     "данные в момент ошибки" & vbCrLf & _
@@ -1528,7 +1528,7 @@ Namespace IO
             If (rootPath Is Nothing) OrElse (rootPath = "") Then Return ""
             ' A file referring to itself gets "", so no self-link is built.
             If (fileName = fileReference) Then Return "" 'This is so that we do not return links to ourself
-            Dim tmpstr As String = ""
+            Dim subPath As String = ""
             Dim L As Int16
             Dim i As Int16
 
@@ -1544,9 +1544,9 @@ Namespace IO
                 'Also, MULTIPLES MUST have been dealt with in a previous step.
 
                 If fileName <> "" Then
-                    tmpstr = Path.GetDirectoryName(fileName).Replace("/", "\")
+                    subPath = Path.GetDirectoryName(fileName).Replace("/", "\")
                     'Strip out the root portion
-                    tmpstr = Mid(tmpstr, CType(Len(rootPath) + 1, Integer))
+                    subPath = Mid(subPath, CType(Len(rootPath) + 1, Integer))
                 End If
 
                 ' Each pass drops one leading segment, so L ends as the number of folder levels
@@ -1555,10 +1555,10 @@ Namespace IO
                 ' and the result "../../img/x.png". With rootPath "C:\site\" the remainder is
                 ' "a\b" and L drops to 1, so rootPath is expected without a trailing backslash. An
                 ' empty fileName gives L = 0, a path relative to rootPath itself.
-                For L = 0 To CType(Len(tmpstr), Int16)
+                For L = 0 To CType(Len(subPath), Int16)
                     'If we see a backslash, add a level, otherwise exit
-                    If InStr(tmpstr, "\", CompareMethod.Binary) <= 0 Then Exit For 'Discontinue this process
-                    tmpstr = Mid(tmpstr, InStr(tmpstr, "\", CompareMethod.Binary) + 1)
+                    If InStr(subPath, "\", CompareMethod.Binary) <= 0 Then Exit For 'Discontinue this process
+                    subPath = Mid(subPath, InStr(subPath, "\", CompareMethod.Binary) + 1)
                 Next
 
                 'At this point, we should have the difference between the rootPath and the fileName's path
@@ -1592,7 +1592,7 @@ Namespace IO
             'Deteremine how many levels to go up by.  If the path is not
             'deep enough, then nothing is returned.
             Dim i As Int16
-            Dim tmpiter As Int16
+            Dim slashPos As Int16
 
             If pathName Is Nothing Then Return ""
             If pathName = "" Then Return ""
@@ -1601,11 +1601,11 @@ Namespace IO
             pathName = pathName.TrimEnd("\"c)
             Try
                 For i = 1 To CType(up, Int16)
-                    tmpiter = CType(InStrRev(pathName, "\"), Int16)
-                    If tmpiter = 0 Then
+                    slashPos = CType(InStrRev(pathName, "\"), Int16)
+                    If slashPos = 0 Then
                         Return ""
                     Else
-                        pathName = Mid(pathName, 1, tmpiter - 1)
+                        pathName = Mid(pathName, 1, slashPos - 1)
                     End If
                 Next
                 Return pathName
