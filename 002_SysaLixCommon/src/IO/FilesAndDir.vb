@@ -428,8 +428,8 @@ Namespace IO
             Try
                 ' The separator follows every element, the last one included. Arrays of more than
                 ' 32,767 elements overflow the Int16 counter and raise.
-                For i = 0 To CInt(arrList.GetUpperBound(0))
-                    result &= arrList(CInt(i)) & separator
+                For i = 0 To arrList.GetUpperBound(0)
+                    result &= arrList(i) & separator
                 Next
                 ' The returned string keeps the trailing separator, while WriteFile trims trailing
                 ' LF and CR and adds one CRLF. With ";" and {"a","b"} the return is "a;b;" and the
@@ -782,10 +782,9 @@ Namespace IO
             End If
 
 
-            Dim fileNo As Int16
-            ' FreeFile hands out an unused VB file number; it is kept as Int16 and converted back
-            ' for each call.
-            fileNo = CType(FreeFile(), Int16)
+            Dim fileNo As Integer
+            ' FreeFile hands out an unused VB file number.
+            fileNo = FreeFile()
 
             If File.Exists(fileName) Then
                 ' Read-only is cleared so the file can be opened for output and truncated.
@@ -796,13 +795,13 @@ Namespace IO
             CreateDir(Path.GetDirectoryName(fileName))
 
             Try
-                FileOpen(CInt(fileNo), fileName, OpenMode.Output)
+                FileOpen(fileNo, fileName, OpenMode.Output)
                 ' Trailing LF characters are trimmed, then trailing CR characters, and PrintLine
                 ' adds one CRLF. Worked: "a\r\n" is written as "a" plus CRLF. "a\r\n\r\n" loses
                 ' only its last pair and is written as "a\r\n" plus CRLF. OpenMode.Output replaces
                 ' the existing content.
                 PrintLine(fileNo, contents.TrimEnd(CChar(vbLf)).TrimEnd(CChar(vbCr)))
-                FileClose(CInt(fileNo))
+                FileClose(fileNo)
 
                 Return True
             Catch ex As Exception
@@ -843,8 +842,8 @@ Namespace IO
                 Return False
             End If
 
-            Dim fileNo As Int16
-            fileNo = CType(FreeFile(), Int16)
+            Dim fileNo As Integer
+            fileNo = FreeFile()
 
             If File.Exists(fileName) Then
                 File.SetAttributes(fileName, FileAttributes.Normal)
@@ -1064,7 +1063,7 @@ Namespace IO
                 Dim fileList() As String
                 ' Only files directly in sourceFolder move; subfolders stay.
                 fileList = Directory.GetFiles(sourceFolder)
-                For i = 0 To CInt(UBound(fileList, 1))
+                For i = 0 To UBound(fileList, 1)
                     If File.Exists(fileList(i)) Then ' Проверяем есть ли файл в папке
                         ' MoveFile replaces a same-named file in destinationFolder and creates
                         ' that folder when missing.
@@ -1213,7 +1212,7 @@ Namespace IO
 
             Try
                 Dim info As New FileInfo(fileName)
-                Return CLng((CULng(info.Length.ToString)))
+                Return info.Length
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.GetFileSize (Возвращаем размер файла)" & vbCrLf & _
                                     "данные в момент ошибки" & vbCrLf & _
@@ -1286,7 +1285,7 @@ Namespace IO
                 Dim files() As String = Directory.GetFiles(dirPath, pattern)
                 Dim fileCounter As Int16
                 ' массив список всех файлов в дирректории
-                For fileCounter = 0 To CInt(files.GetUpperBound(0))
+                For fileCounter = 0 To files.GetUpperBound(0)
                     arrList.Add(files(fileCounter))
                 Next
                 If isRecursion = IsRecursion.FalseRecursion Then
@@ -1298,7 +1297,7 @@ Namespace IO
                 Dim subDirs() As String
                 subDirs = Directory.GetDirectories(dirPath)
                 Dim i As Int32
-                For i = 0 To CInt(subDirs.Length - 1)
+                For i = 0 To subDirs.Length - 1
                     ' Errors in subfolders are appended to errorString while the result stays
                     ' True, so callers must check errorString as well.
                     GetFilesListRecursion(subDirs(i), arrList, IsRecursion.TrueRecursion, pattern, errorString)
@@ -1332,7 +1331,7 @@ Namespace IO
                     Dim fileCounter As Int16
                     ' массив список всех файлов в дирректории
                     ' Only add files which meet the filter to the list.
-                    For fileCounter = 0 To CInt(files.GetUpperBound(0))
+                    For fileCounter = 0 To files.GetUpperBound(0)
                         ' mask is a substring test on the full path; the default "" matches every
                         ' file.
                         If files(fileCounter).IndexOf(mask) >= 0 Then
@@ -1355,7 +1354,7 @@ Namespace IO
                 Dim subDirs() As String
                 subDirs = Directory.GetDirectories(pathName)
                 Dim i As Int32
-                For i = 0 To CInt(subDirs.Length - 1)
+                For i = 0 To subDirs.Length - 1
                     GetFilesListByFilter(subDirs(i), arrList, IsRecursion.TrueRecursion, filter, errorString, mask, isFullPathOrName)
                 Next
                 Return True
@@ -1375,7 +1374,7 @@ Namespace IO
                 ' too. A missing dirPath raises in GetDirectories and returns False.
                 Dim dirs() As String = Directory.GetDirectories(dirPath, pattern)
                 Dim dirCounter As Int16
-                For dirCounter = 0 To CInt(dirs.GetUpperBound(0))
+                For dirCounter = 0 To dirs.GetUpperBound(0)
                     arrList.Add(dirs(dirCounter))
                 Next
                 If isRecursion = IsRecursion.FalseRecursion Then
@@ -1387,7 +1386,7 @@ Namespace IO
                 Dim subDirs() As String
                 subDirs = Directory.GetDirectories(dirPath)
                 Dim i As Int32
-                For i = 0 To CInt(subDirs.Length - 1)
+                For i = 0 To subDirs.Length - 1
                     GetFoldersListRecursion(subDirs(i), arrList, IsRecursion.TrueRecursion, pattern, errorString)
                 Next
                 Return True
@@ -1475,7 +1474,7 @@ Namespace IO
 
                 AcceptFile = False
 
-                For L = 0 To CInt(filters.GetUpperBound(0))
+                For L = 0 To filters.GetUpperBound(0)
                     If UCase(ext) Like UCase(filters(L)) Then
                         AcceptFile = True
                         Exit For
@@ -1546,7 +1545,7 @@ Namespace IO
                 If fileName <> "" Then
                     subPath = Path.GetDirectoryName(fileName).Replace("/", "\")
                     'Strip out the root portion
-                    subPath = Mid(subPath, CType(Len(rootPath) + 1, Integer))
+                    subPath = Mid(subPath, Len(rootPath) + 1)
                 End If
 
                 ' Each pass drops one leading segment, so L ends as the number of folder levels
