@@ -64,9 +64,7 @@ Namespace IO
                 Dim executionAssembly As Assembly = System.Reflection.Assembly.LoadFile(ApplicationExecutable)
                 Dim manifestResourceNames() As String = executionAssembly.GetManifestResourceNames
                 Dim resName As String = ""
-                Dim tmpstr As String = ""
                 For Each resName In manifestResourceNames
-                    tmpstr &= resName & vbCrLf
                     ' A short name resolves to the first manifest name, in manifest order, that
                     ' contains "." & resourceName after position 0. For example "Settings.xml"
                     ' matches "App.Resources.Settings.xml". A name that matches nothing passes
@@ -1173,8 +1171,6 @@ Namespace IO
             End While
             If (key = "APPDATA") And (retStr = "") Then
                 retStr = userProfile & "\Application Data"
-            Else
-                retStr = retStr
             End If
 
             Return retStr
