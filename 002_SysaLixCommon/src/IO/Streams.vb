@@ -15,7 +15,7 @@ Namespace IO
   ''' </summary>
   Public Class Streams
 
-    Dim ecd As New SysaLix.Common.Coding.Converter
+    Dim encodingConverter As New SysaLix.Common.Coding.Converter
 
     Sub New()
 
@@ -35,11 +35,11 @@ Namespace IO
       Dim strBuilder As New System.Text.StringBuilder
       Dim _reader As System.IO.StreamReader = Nothing
       Try
-        ecd.SOURCE_ENCODING = SysaLix.Common.Coding.Converter.GetEncodingIs(encoding, codePage)
+        encodingConverter.SOURCE_ENCODING = SysaLix.Common.Coding.Converter.GetEncodingIs(encoding, codePage)
 
         ' Byte order mark detection is off, so a mark for some other encoding cannot switch away
         ' from the chosen encoding.
-        _reader = New System.IO.StreamReader(fileName, ecd.SOURCE_ENCODING, detectEncodingFromByteOrderMarks:=False)
+        _reader = New System.IO.StreamReader(fileName, encodingConverter.SOURCE_ENCODING, detectEncodingFromByteOrderMarks:=False)
         strBuilder = New System.Text.StringBuilder(_reader.ReadToEnd)
         _reader.Close()
         Return strBuilder
@@ -180,12 +180,12 @@ Namespace IO
       Try
         ' The target encoding is stored on the shared converter and the writer below is created
         ' from it.
-        ecd.TARGET_ENCODING = SysaLix.Common.Coding.Converter.GetEncodingIs(encoding, codePage)
+        encodingConverter.TARGET_ENCODING = SysaLix.Common.Coding.Converter.GetEncodingIs(encoding, codePage)
 
-        Dim decoded As New System.Text.StringBuilder(ecd.ConvertTextEncoding(strBuilder.ToString))
+        Dim decoded As New System.Text.StringBuilder(encodingConverter.ConvertTextEncoding(strBuilder.ToString))
 
         ' Append is False, so an existing file is replaced entirely rather than added to.
-        sw = New System.IO.StreamWriter(fileName, False, ecd.TARGET_ENCODING)
+        sw = New System.IO.StreamWriter(fileName, False, encodingConverter.TARGET_ENCODING)
         sw.Write(strBuilder)
 
       Catch ex As Exception
@@ -224,7 +224,7 @@ Namespace IO
       End If
 
       Try
-        Dim decoded As New System.Text.StringBuilder(ecd.ConvertTextEncoding(strBuilder.ToString))
+        Dim decoded As New System.Text.StringBuilder(encodingConverter.ConvertTextEncoding(strBuilder.ToString))
         ' Append is False, so the file is overwritten.
         sw = New System.IO.StreamWriter(fileName, False, encoding)
         sw.Write(strBuilder)
