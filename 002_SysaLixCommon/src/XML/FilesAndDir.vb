@@ -3,7 +3,7 @@ Namespace XML
    ''' Message prefixes end with a space so the detail text can be appended directly.
    ''' </summary>
    Public Class Errors
-      Friend Shared k As String = "Ошибка! "
+      Friend Shared GeneralErrors As String = "Ошибка! "
       Friend Shared DataErrors As String = "Ошибка в данных! "
    End Class
    Public Class Strings
