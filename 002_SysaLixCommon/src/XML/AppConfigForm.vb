@@ -295,9 +295,9 @@ Public Class AppConfigForm
 
             DefineCommentsExpression()
 
-            Dim friex As New RegexExp.FindReplace(appConfigFile)
-            Dim matched As Boolean = False
-            Dim match As ArrayList = friex.GetMatchArrayList(expression, matched, RegexExp.FindReplace.regexExpOptions.CMWC, False)
+            Dim finder As New RegexExp.FindReplace(appConfigFile)
+            Dim hasError As Boolean = False
+            Dim match As ArrayList = finder.GetMatchArrayList(expression, hasError, RegexExp.FindReplace.regexExpOptions.CMWC, False)
             If match.Count > 0 Then
                 ' Only the first matching comment is shown.
                 txtSettingComment.Text = match.Item(0).ToString()
@@ -445,40 +445,40 @@ Public Class AppConfigForm
 
     Public Function UpdateItemComments(ByVal key As String, _
                                      ByVal comments As String) As Boolean
-        Dim Fx As New RegexExp.FindReplace(appConfigFile)
+        Dim finder As New RegexExp.FindReplace(appConfigFile)
 
-        Dim m As Boolean : m = False
+        Dim hasError As Boolean : hasError = False
 
         ' Replaces an existing comment for this key. The file is rewritten only when the replace
-        ' returns text and leaves m False.
-        Dim Replacement As String = Fx.Replace(expression, "<!-- """ & key & """ " & comments & " -->", m, RegexExp.FindReplace.regexExpOptions.CMWC)
-        If Replacement.Length > 0 And m = False Then
+        ' returns text and leaves hasError False.
+        Dim Replacement As String = finder.Replace(expression, "<!-- """ & key & """ " & comments & " -->", hasError, RegexExp.FindReplace.regexExpOptions.CMWC)
+        If Replacement.Length > 0 And hasError = False Then
             FilesAndDir.WriteFile(appConfigFile, Replacement, "")
 
-            Fx = Nothing
+            finder = Nothing
             Return True
         Else
             key = key.Replace(" ", "\s")
 
             ' Matches leading whitespace plus the add element for this key, so the new comment is
             ' placed on its own indented line above that element.
-            Dim express As String = "\s+<add\skey=""" & key & """(.+?)>"
-            Dim match As ArrayList = Fx.GetMatchArrayList(express, m, RegexExp.FindReplace.regexExpOptions.CMWC, False)
+            Dim addExpression As String = "\s+<add\skey=""" & key & """(.+?)>"
+            Dim match As ArrayList = finder.GetMatchArrayList(addExpression, hasError, RegexExp.FindReplace.regexExpOptions.CMWC, False)
 
             ' Spaces are restored so the written comment holds the key as the user sees it.
             key = key.Replace("\s", " ")
 
             ' Zero or several matching add elements leave the file untouched and return False.
             If match.Count = 1 Then
-                Replacement = Fx.Replace(express, vbCrLf & "    <!-- """ & key & """ " & comments & " -->" & match.Item(0).ToString, m, RegexExp.FindReplace.regexExpOptions.CMWC)
+                Replacement = finder.Replace(addExpression, vbCrLf & "    <!-- """ & key & """ " & comments & " -->" & match.Item(0).ToString, hasError, RegexExp.FindReplace.regexExpOptions.CMWC)
 
                 FilesAndDir.WriteFile(appConfigFile, Replacement, "")
 
-                Fx = Nothing
+                finder = Nothing
 
                 Return True
             Else
-                Fx = Nothing
+                finder = Nothing
                 Return False
             End If
         End If
