@@ -86,19 +86,19 @@ Public Class WMI
          End Try
 
          Dim objCIMService As ManagementObjectSearcher
-         Dim c As ManagementObject
+         Dim disk As ManagementObject
 
          objCIMService = New ManagementObjectSearcher("Select * From Win32_LogicalDisk")
          Dim diskEnumerator As ManagementObjectCollection.ManagementObjectEnumerator = objCIMService.Get().GetEnumerator()
          diskEnumerator.Reset()
          diskEnumerator.MoveNext()
-         c = CType(diskEnumerator.Current, ManagementObject)
+         disk = CType(diskEnumerator.Current, ManagementObject)
          For Each prop As ManagementObject In objCIMService.Get()
-            c = prop
-            If Not c("DeviceID") Is Nothing Then
+            disk = prop
+            If Not disk("DeviceID") Is Nothing Then
                Try
-                  If c("DeviceID").ToString.IndexOf("C:") = 0 Then
-                     wmi_osi.volumeSerialC = c("VolumeSerialNumber").ToString
+                  If disk("DeviceID").ToString.IndexOf("C:") = 0 Then
+                     wmi_osi.volumeSerialC = disk("VolumeSerialNumber").ToString
                      Exit For
                   End If
                Catch ex As Exception
@@ -192,16 +192,16 @@ Public Class WMI
          For Each queryObj As Management.ManagementObject In searcherSID.Get()
             If queryObj.Path.ToString.IndexOf("S-1-1-0") > 0 Then
                Dim finder As New RegexExp.FindReplace(queryObj.Path.ToString)
-               Dim ss1 As Integer
-               Dim ss As String = finder.GetOneMatch("Name=\\"".*\\", False, RegexExp.FindReplace.regexExpOptions.CMWC) _
+               Dim nameEnd As Integer
+               Dim accountName As String = finder.GetOneMatch("Name=\\"".*\\", False, RegexExp.FindReplace.regexExpOptions.CMWC) _
                .Replace("Name=\""", "")
-               ss1 = ss.IndexOf("\")
-               Return ss.Substring(0, ss1)
+               nameEnd = accountName.IndexOf("\")
+               Return accountName.Substring(0, nameEnd)
             End If
          Next
       Catch ex As Exception
-         Dim ErrorName As String = System.Reflection.MethodBase.GetCurrentMethod().Name
-         Logger.Wrapper.ShowError("Error In " & ErrorName & " " _
+         Dim methodName As String = System.Reflection.MethodBase.GetCurrentMethod().Name
+         Logger.Wrapper.ShowError("Error In " & methodName & " " _
                    & vbCrLf & "details: " _
                    & Logger.FixIt.ErrorDetails(ex), Constants.MessageType.Errors, True, False, True)
       End Try
