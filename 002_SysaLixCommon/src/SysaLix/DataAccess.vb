@@ -103,11 +103,11 @@ Public Class DataAccess
             Return ""
         Catch ex As Exception
             connectionString.Close()
-            Return "Error in CreateMySqlCommand" & Chr(13) & Chr(10) & _
-                                "details :" & Chr(13) & Chr(10) & _
-                                "sqlQuery = " & sqlQuery.ToString() & Chr(13) & Chr(10) & _
-                                "сonnectionString = " & connectionString.ToString() & Chr(13) & Chr(10) & _
-                                Chr(13) & Chr(10) & Chr(13) & Chr(10) & Common.Logger.FixIt.ErrorDetails(ex)
+            Return "Error in CreateMySqlCommand" & vbCrLf & _
+                                "details :" & vbCrLf & _
+                                "sqlQuery = " & sqlQuery.ToString() & vbCrLf & _
+                                "сonnectionString = " & connectionString.ToString() & vbCrLf & _
+                                vbCrLf & vbCrLf & Common.Logger.FixIt.ErrorDetails(ex)
         End Try
     End Function
 
