@@ -124,7 +124,7 @@ Public Class AppConfigForm
         End Try
     End Sub
 
-#Region " сохранÐºÐ° подробноÑтей формы "
+#Region " сохранка подробностей формы "
 
     Private Sub AppConfigForm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         UnloadConfigSettings(True)
@@ -140,7 +140,7 @@ Public Class AppConfigForm
 
 #End Region
 
-#Region "Sub-Ðункции"
+#Region "Sub-Функции"
 
 #Region " Form Parameters "
 
@@ -283,7 +283,7 @@ Public Class AppConfigForm
 
 #End Region
 
-#Region " ПодвÑзка к listview " ' "multiselect" =false
+#Region " Подвязка к listview " ' "multiselect" =false
 
     Private Sub lvSettings_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvSettings.SelectedIndexChanged
         lblMessage.Text = ""
