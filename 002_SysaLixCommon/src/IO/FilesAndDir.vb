@@ -64,9 +64,7 @@ Namespace IO
                 Dim executionAssembly As Assembly = System.Reflection.Assembly.LoadFile(ApplicationExecutable)
                 Dim manifestResourceNames() As String = executionAssembly.GetManifestResourceNames
                 Dim resName As String = ""
-                Dim tmpstr As String = ""
                 For Each resName In manifestResourceNames
-                    tmpstr &= resName & vbCrLf
                     ' A short name resolves to the first manifest name, in manifest order, that
                     ' contains "." & resourceName after position 0. For example "Settings.xml"
                     ' matches "App.Resources.Settings.xml". A name that matches nothing passes
@@ -88,9 +86,9 @@ Namespace IO
                             ' This branch does not use encoding. The StreamReader reads UTF-8
                             ' unless the data starts with a byte order mark.
                             Dim reader As StreamReader = New StreamReader(manifestResourceStream)
-                            Dim teamsDoc As New XmlDocument
-                            teamsDoc.LoadXml(reader.ReadToEnd())
-                            Return teamsDoc
+                            Dim xmlDoc As New XmlDocument
+                            xmlDoc.LoadXml(reader.ReadToEnd())
+                            Return xmlDoc
                         Case ".ico"
                             Return New Icon(manifestResourceStream)
                         Case ".bmp", ".gif", ".jpg", ".jpeg", ".exif", ".wmf", ".emf", ".png", ".tif", ".tiff"
@@ -325,15 +323,15 @@ Namespace IO
             Try
                 ' With isRecursive the files of the subfolders are examined too.
                 Dim listOfFiles() As String = System.IO.Directory.GetFiles(folderPath, "*", If(isRecursive, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly))
-                For zz As Integer = 0 To listOfFiles.GetUpperBound(0)
+                For i As Integer = 0 To listOfFiles.GetUpperBound(0)
                     ' The test runs on the file name without its extension, and an empty killMask
                     ' selects every file.
-                    If System.IO.Path.GetFileNameWithoutExtension(listOfFiles(zz)).IndexOf(killMask) <> -1 Then
+                    If System.IO.Path.GetFileNameWithoutExtension(listOfFiles(i)).IndexOf(killMask) <> -1 Then
                         ' Failures on single files are not reported; FileDelete's result is
                         ' dropped.
-                        FileDelete(listOfFiles(zz))
+                        FileDelete(listOfFiles(i))
                     End If
-                Next zz
+                Next i
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.KillTmpFiles (Удаляем все файлы в директории в имени которых встречается подстрока killMask)" & vbCrLf & _
                                     "данные в момент ошибки" & vbCrLf & _
@@ -428,8 +426,8 @@ Namespace IO
             Try
                 ' The separator follows every element, the last one included. Arrays of more than
                 ' 32,767 elements overflow the Int16 counter and raise.
-                For i = 0 To CInt(arrList.GetUpperBound(0))
-                    result &= arrList(CInt(i)) & separator
+                For i = 0 To arrList.GetUpperBound(0)
+                    result &= arrList(i) & separator
                 Next
                 ' The returned string keeps the trailing separator, while WriteFile trims trailing
                 ' LF and CR and adds one CRLF. With ";" and {"a","b"} the return is "a;b;" and the
@@ -744,13 +742,13 @@ Namespace IO
         ''' <param name="search">Что ищем в файле</param>
         ''' <remarks></remarks>
         Public Shared Function SearchInFile(ByVal fileName As String, ByVal search As String) As Boolean
-            Dim regbody As New RegexExp.FindReplace
+            Dim finder As New RegexExp.FindReplace
 
             Try
                 ' The text comes from the encoding-detecting FileToString; a missing file gives ""
                 ' to search.
-                regbody.TextToParse = FileToString(fileName)
-                If regbody.GetOneMatchByNumber(search, RegexExp.FindReplace.numberMatch.First, RegexExp.FindReplace.regexExpOptions.CMSWC) <> "" Then
+                finder.TextToParse = FileToString(fileName)
+                If finder.GetOneMatchByNumber(search, RegexExp.FindReplace.numberMatch.First, RegexExp.FindReplace.regexExpOptions.CMSWC) <> "" Then
                     Return True
                 End If
                 ' No match leaves the function at its default result, False.
@@ -762,7 +760,7 @@ Namespace IO
                                      "search( Что ищем в файле ) = " & search.ToString & vbCrLf + vbCrLf + vbCrLf + _
                                      Logger.FixIt.ErrorDetails(ex))
             Finally
-                regbody = Nothing
+                finder = Nothing
             End Try
         End Function
 
@@ -782,10 +780,9 @@ Namespace IO
             End If
 
 
-            Dim fileNo As Int16
-            ' FreeFile hands out an unused VB file number; it is kept as Int16 and converted back
-            ' for each call.
-            fileNo = CType(FreeFile(), Int16)
+            Dim fileNo As Integer
+            ' FreeFile hands out an unused VB file number.
+            fileNo = FreeFile()
 
             If File.Exists(fileName) Then
                 ' Read-only is cleared so the file can be opened for output and truncated.
@@ -796,13 +793,13 @@ Namespace IO
             CreateDir(Path.GetDirectoryName(fileName))
 
             Try
-                FileOpen(CInt(fileNo), fileName, OpenMode.Output)
+                FileOpen(fileNo, fileName, OpenMode.Output)
                 ' Trailing LF characters are trimmed, then trailing CR characters, and PrintLine
                 ' adds one CRLF. Worked: "a\r\n" is written as "a" plus CRLF. "a\r\n\r\n" loses
                 ' only its last pair and is written as "a\r\n" plus CRLF. OpenMode.Output replaces
                 ' the existing content.
                 PrintLine(fileNo, contents.TrimEnd(CChar(vbLf)).TrimEnd(CChar(vbCr)))
-                FileClose(CInt(fileNo))
+                FileClose(fileNo)
 
                 Return True
             Catch ex As Exception
@@ -843,8 +840,8 @@ Namespace IO
                 Return False
             End If
 
-            Dim fileNo As Int16
-            fileNo = CType(FreeFile(), Int16)
+            Dim fileNo As Integer
+            fileNo = FreeFile()
 
             If File.Exists(fileName) Then
                 File.SetAttributes(fileName, FileAttributes.Normal)
@@ -856,9 +853,9 @@ Namespace IO
                 ' encoding's preamble when it has one (3 bytes for UTF-8). Appending to a
                 ' non-empty file adds no second preamble. FileToString counts on this 3-byte
                 ' preamble when it compares lengths.
-                Dim buf As New StreamWriter(fileName, isAppend, encoding)
-                buf.Write(contents)
-                buf.Close()
+                Dim writer As New StreamWriter(fileName, isAppend, encoding)
+                writer.Write(contents)
+                writer.Close()
                 Return True
             Catch ex As Exception
                 errorBuffer = Logger.FixIt.ErrorDetails(ex)
@@ -1024,15 +1021,15 @@ Namespace IO
         End Function
 
         Public Shared Function MoveFileWithLock(ByVal sourceFileName As String, ByVal destinationFileName As String) As Boolean
-            Dim asciiFileStream As FileStream = Nothing
+            Dim sourceStream As FileStream = Nothing
             Try
                 ' ReadWrite access with the default FileShare.Read keeps other writers out while
                 ' the copy is made.
-                asciiFileStream = New FileStream(sourceFileName, FileMode.Open, FileAccess.ReadWrite)
+                sourceStream = New FileStream(sourceFileName, FileMode.Open, FileAccess.ReadWrite)
                 ' A failed copy returns its error text; the source then stays where it is.
-                If WriteStreamToFile(asciiFileStream, destinationFileName) <> "" Then Return False
+                If WriteStreamToFile(sourceStream, destinationFileName) <> "" Then Return False
                 ' The source must be closed before FileDelete can remove it.
-                asciiFileStream.Close()
+                sourceStream.Close()
                 ' If the source cannot be deleted, the copy is removed again so the file exists in
                 ' one place only.
                 If Not FileDelete(sourceFileName) Then
@@ -1043,8 +1040,8 @@ Namespace IO
             Catch
                 Return False
             Finally
-                If Not (asciiFileStream Is Nothing) Then
-                    asciiFileStream.Close()
+                If Not (sourceStream Is Nothing) Then
+                    sourceStream.Close()
                 End If
             End Try
         End Function
@@ -1064,7 +1061,7 @@ Namespace IO
                 Dim fileList() As String
                 ' Only files directly in sourceFolder move; subfolders stay.
                 fileList = Directory.GetFiles(sourceFolder)
-                For i = 0 To CInt(UBound(fileList, 1))
+                For i = 0 To UBound(fileList, 1)
                     If File.Exists(fileList(i)) Then ' Проверяем есть ли файл в папке
                         ' MoveFile replaces a same-named file in destinationFolder and creates
                         ' that folder when missing.
@@ -1174,8 +1171,6 @@ Namespace IO
             End While
             If (key = "APPDATA") And (retStr = "") Then
                 retStr = userProfile & "\Application Data"
-            Else
-                retStr = retStr
             End If
 
             Return retStr
@@ -1212,8 +1207,8 @@ Namespace IO
             If Not (File.Exists(fileName)) Then Return 0
 
             Try
-                Dim reader As New FileInfo(fileName)
-                Return CLng((CULng(reader.Length.ToString)))
+                Dim info As New FileInfo(fileName)
+                Return info.Length
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.GetFileSize (Возвращаем размер файла)" & vbCrLf & _
                                     "данные в момент ошибки" & vbCrLf & _
@@ -1286,7 +1281,7 @@ Namespace IO
                 Dim files() As String = Directory.GetFiles(dirPath, pattern)
                 Dim fileCounter As Int16
                 ' массив список всех файлов в дирректории
-                For fileCounter = 0 To CInt(files.GetUpperBound(0))
+                For fileCounter = 0 To files.GetUpperBound(0)
                     arrList.Add(files(fileCounter))
                 Next
                 If isRecursion = IsRecursion.FalseRecursion Then
@@ -1298,7 +1293,7 @@ Namespace IO
                 Dim subDirs() As String
                 subDirs = Directory.GetDirectories(dirPath)
                 Dim i As Int32
-                For i = 0 To CInt(subDirs.Length - 1)
+                For i = 0 To subDirs.Length - 1
                     ' Errors in subfolders are appended to errorString while the result stays
                     ' True, so callers must check errorString as well.
                     GetFilesListRecursion(subDirs(i), arrList, IsRecursion.TrueRecursion, pattern, errorString)
@@ -1332,7 +1327,7 @@ Namespace IO
                     Dim fileCounter As Int16
                     ' массив список всех файлов в дирректории
                     ' Only add files which meet the filter to the list.
-                    For fileCounter = 0 To CInt(files.GetUpperBound(0))
+                    For fileCounter = 0 To files.GetUpperBound(0)
                         ' mask is a substring test on the full path; the default "" matches every
                         ' file.
                         If files(fileCounter).IndexOf(mask) >= 0 Then
@@ -1355,7 +1350,7 @@ Namespace IO
                 Dim subDirs() As String
                 subDirs = Directory.GetDirectories(pathName)
                 Dim i As Int32
-                For i = 0 To CInt(subDirs.Length - 1)
+                For i = 0 To subDirs.Length - 1
                     GetFilesListByFilter(subDirs(i), arrList, IsRecursion.TrueRecursion, filter, errorString, mask, isFullPathOrName)
                 Next
                 Return True
@@ -1375,7 +1370,7 @@ Namespace IO
                 ' too. A missing dirPath raises in GetDirectories and returns False.
                 Dim dirs() As String = Directory.GetDirectories(dirPath, pattern)
                 Dim dirCounter As Int16
-                For dirCounter = 0 To CInt(dirs.GetUpperBound(0))
+                For dirCounter = 0 To dirs.GetUpperBound(0)
                     arrList.Add(dirs(dirCounter))
                 Next
                 If isRecursion = IsRecursion.FalseRecursion Then
@@ -1387,7 +1382,7 @@ Namespace IO
                 Dim subDirs() As String
                 subDirs = Directory.GetDirectories(dirPath)
                 Dim i As Int32
-                For i = 0 To CInt(subDirs.Length - 1)
+                For i = 0 To subDirs.Length - 1
                     GetFoldersListRecursion(subDirs(i), arrList, IsRecursion.TrueRecursion, pattern, errorString)
                 Next
                 Return True
@@ -1475,7 +1470,7 @@ Namespace IO
 
                 AcceptFile = False
 
-                For L = 0 To CInt(filters.GetUpperBound(0))
+                For L = 0 To filters.GetUpperBound(0)
                     If UCase(ext) Like UCase(filters(L)) Then
                         AcceptFile = True
                         Exit For
@@ -1528,7 +1523,7 @@ Namespace IO
             If (rootPath Is Nothing) OrElse (rootPath = "") Then Return ""
             ' A file referring to itself gets "", so no self-link is built.
             If (fileName = fileReference) Then Return "" 'This is so that we do not return links to ourself
-            Dim tmpstr As String = ""
+            Dim subPath As String = ""
             Dim L As Int16
             Dim i As Int16
 
@@ -1544,9 +1539,9 @@ Namespace IO
                 'Also, MULTIPLES MUST have been dealt with in a previous step.
 
                 If fileName <> "" Then
-                    tmpstr = Path.GetDirectoryName(fileName).Replace("/", "\")
+                    subPath = Path.GetDirectoryName(fileName).Replace("/", "\")
                     'Strip out the root portion
-                    tmpstr = Mid(tmpstr, CType(Len(rootPath) + 1, Integer))
+                    subPath = Mid(subPath, Len(rootPath) + 1)
                 End If
 
                 ' Each pass drops one leading segment, so L ends as the number of folder levels
@@ -1555,10 +1550,10 @@ Namespace IO
                 ' and the result "../../img/x.png". With rootPath "C:\site\" the remainder is
                 ' "a\b" and L drops to 1, so rootPath is expected without a trailing backslash. An
                 ' empty fileName gives L = 0, a path relative to rootPath itself.
-                For L = 0 To CType(Len(tmpstr), Int16)
+                For L = 0 To CType(Len(subPath), Int16)
                     'If we see a backslash, add a level, otherwise exit
-                    If InStr(tmpstr, "\", CompareMethod.Binary) <= 0 Then Exit For 'Discontinue this process
-                    tmpstr = Mid(tmpstr, InStr(tmpstr, "\", CompareMethod.Binary) + 1)
+                    If InStr(subPath, "\", CompareMethod.Binary) <= 0 Then Exit For 'Discontinue this process
+                    subPath = Mid(subPath, InStr(subPath, "\", CompareMethod.Binary) + 1)
                 Next
 
                 'At this point, we should have the difference between the rootPath and the fileName's path
@@ -1592,7 +1587,7 @@ Namespace IO
             'Deteremine how many levels to go up by.  If the path is not
             'deep enough, then nothing is returned.
             Dim i As Int16
-            Dim tmpiter As Int16
+            Dim slashPos As Int16
 
             If pathName Is Nothing Then Return ""
             If pathName = "" Then Return ""
@@ -1601,11 +1596,11 @@ Namespace IO
             pathName = pathName.TrimEnd("\"c)
             Try
                 For i = 1 To CType(up, Int16)
-                    tmpiter = CType(InStrRev(pathName, "\"), Int16)
-                    If tmpiter = 0 Then
+                    slashPos = CType(InStrRev(pathName, "\"), Int16)
+                    If slashPos = 0 Then
                         Return ""
                     Else
-                        pathName = Mid(pathName, 1, tmpiter - 1)
+                        pathName = Mid(pathName, 1, slashPos - 1)
                     End If
                 Next
                 Return pathName
