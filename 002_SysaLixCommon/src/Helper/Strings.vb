@@ -328,13 +328,13 @@ Namespace Helper
             Dim list(hashTable.Count - 1) As String
             Dim j As Short = 0
             Try
-                Dim x As IDictionaryEnumerator = hashTable.GetEnumerator()
-                While x.MoveNext()
+                Dim en As IDictionaryEnumerator = hashTable.GetEnumerator()
+                While en.MoveNext()
                     ' Passing "?" as separator returns the keys alone.
                     If separator = "?"c Then
-                        list(j) = x.Key
+                        list(j) = en.Key
                     Else
-                        list(j) = x.Key + separator + x.Value
+                        list(j) = en.Key + separator + en.Value
                     End If
                     j += 1
                 End While
