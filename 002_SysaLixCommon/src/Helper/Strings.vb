@@ -125,10 +125,10 @@ Namespace Helper
         ''' Nothing from GetValue makes Split throw, and that is rethrown with the message only.
         ''' </summary>
         Public Shared Function FillArrayByKey(ByRef appConfigFile As String, ByVal key As String, Optional separator As String = "|") As String()
-            Dim [set] As New AppSettings(appConfigFile, "appSettings")
+            Dim settings As New AppSettings(appConfigFile, "appSettings")
             Dim list As String
             Try
-                list = [set].GetValue(key)
+                list = settings.GetValue(key)
                 ' String.Split here takes Chars, so only the first character of separator is used.
                 ' The same applies in FillCombo.
                 Return list.Split(separator)
@@ -142,10 +142,10 @@ Namespace Helper
         ''' </summary>
         Public Shared Function FillComboByKey(ByRef combo As ComboBox, ByRef appConfigFile As String, ByVal key As String, _
                                 Optional separator As String = "|") As Boolean
-            Dim [set] As New AppSettings(appConfigFile, "appSettings")
+            Dim settings As New AppSettings(appConfigFile, "appSettings")
             Dim list As String
             Try
-                list = [set].GetValue(key)
+                list = settings.GetValue(key)
                 Return FillCombo(combo, list, separator)
             Catch x As Exception
                 ' Лень в логи настраивать надеюсь программист сам разберется
@@ -160,16 +160,16 @@ Namespace Helper
             If list Is Nothing OrElse list = "" Then Return False
             Try
                 combo.Items.Clear()
-                Dim str As String() = list.Split(separator)
+                Dim pieces As String() = list.Split(separator)
                 Dim i As Short
                 ' The loop deliberately stops one short of the upper bound. After the loop, i
                 ' holds the upper bound, which the next line uses to reach the last piece.
-                For i = 0 To str.GetUpperBound(0) - 1
-                    combo.Items.Add(str(i).Trim)
+                For i = 0 To pieces.GetUpperBound(0) - 1
+                    combo.Items.Add(pieces(i).Trim)
                 Next
                 ' The last piece is converted from String to Integer. A non-numeric or
                 ' out-of-range value throws and ends in the Catch below.
-                combo.SelectedIndex = str(i)
+                combo.SelectedIndex = pieces(i)
                 ' list is ByRef and is overwritten with the selected item's text. On an early
                 ' False return for Nothing or "" it is left as is, and the combo is not cleared.
                 list = combo.SelectedItem
@@ -1202,12 +1202,12 @@ Namespace Helper
             If arr1 Is Nothing OrElse arr1.Length = 0 Then Return arr2
             If arr2 Is Nothing OrElse arr2.Length = 0 Then Return arr1
             Try
-                Dim d As Integer = arr1.Length - 1
+                Dim lastIndex As Integer = arr1.Length - 1
                 ' ReDim Preserve allocates a new array. The caller's arr1 variable still points to
                 ' the old one.
-                ReDim Preserve arr1(d + arr2.Length)
+                ReDim Preserve arr1(lastIndex + arr2.Length)
                 For i As Integer = 1 To arr2.Length
-                    arr1(d + i) = arr2(i - 1)
+                    arr1(lastIndex + i) = arr2(i - 1)
                 Next
                 Return arr1
             Catch x As Exception
