@@ -751,7 +751,7 @@ Namespace Helper
                         If trimString <> "" AndAlso arrSplit(count) <> "" AndAlso arrSplit(count) IsNot Nothing Then
                             arrSplit(count) = Trim(arrSplit(count), trimString)
                         End If
-                        input = input.Substring(input.IndexOf(splitter) + CInt(splitter.Length))
+                        input = input.Substring(input.IndexOf(splitter) + splitter.Length)
                     Loop While input.IndexOf(splitter) >= 0
                     ' Every splitter is taken by the loop, so the nested call only adds the last
                     ' piece, and the call depth stays at two however many pieces there are.
@@ -834,7 +834,7 @@ Namespace Helper
                 ' on CR. So both CRLF and bare CR break lines, while a bare LF does not.
                 If separator = vbCrLf Then
                     input = input.Replace(vbCrLf, Chr(13))
-                    separator = CChar(Chr(13))
+                    separator = Chr(13)
                 End If
                 Dim arrInput As String() = {""}
                 Split(input, separator, arrInput, (-1), trimString)
