@@ -581,7 +581,7 @@ Namespace Helper
                 ' The meta tag declares windows-1251, so the page only matches its declaration
                 ' when written in that encoding. With isHeader False, just the escaped fragment is
                 ' returned.
-                Dim head As String = "<html><head>" & vbCrLf & _
+                Return "<html><head>" & vbCrLf & _
                                     "<meta http-equiv='Content-Type' content='text/html; charset=windows-1251'>" & _
                                     "<title>NewTitle</title>" & _
                                     "</head>" & _
@@ -610,7 +610,6 @@ Namespace Helper
                                     "<body>" & vbCrLf & _
                                     input & vbCrLf & _
                                     "</body></html>"
-                Return head
             Catch x As Exception
                 Throw New Exception(x.Message)
             End Try
@@ -909,9 +908,7 @@ Namespace Helper
             If bytes Is Nothing Then Return ""
             Dim ret As String = ""
             Try
-                Dim lBoundBytes As Integer = LBound(bytes)
-                Dim uBounds As Integer = UBound(bytes)
-                For i As Integer = lBoundBytes To uBounds
+                For i As Integer = LBound(bytes) To UBound(bytes)
                     Select Case isFilter
                         Case True
                             If bytes(i) >= 32 Then ret &= Chr(bytes(i))
