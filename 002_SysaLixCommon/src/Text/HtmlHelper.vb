@@ -369,8 +369,8 @@ Namespace Text
                 rusString = Replace(rusString, "%D0%81", "Ё")
                 Return rusString.Replace("%20", " ")
             Catch ex As Exception
-                Dim errMesage As String = Reflection.MethodInfo.GetCurrentMethod.Name
-                Throw New Exception("ErrorIn " & errMesage & " " & vbCrLf & ex.ToString)
+                Dim methodName As String = Reflection.MethodInfo.GetCurrentMethod.Name
+                Throw New Exception("ErrorIn " & methodName & " " & vbCrLf & ex.ToString)
             End Try
         End Function
 
@@ -509,8 +509,8 @@ Namespace Text
                 rusString = Replace(rusString, "u1103?", "я")
                 Return rusString
             Catch ex As Exception
-                Dim errMesage As String = Reflection.MethodInfo.GetCurrentMethod.Name
-                Throw New Exception("ErrorIn " & errMesage & " " & vbCrLf & ex.ToString)
+                Dim methodName As String = Reflection.MethodInfo.GetCurrentMethod.Name
+                Throw New Exception("ErrorIn " & methodName & " " & vbCrLf & ex.ToString)
             End Try
         End Function
 
@@ -592,8 +592,8 @@ Namespace Text
                 rusString = Replace(rusString, "%u044f", "я")
                 Return rusString
             Catch ex As Exception
-                Dim errMesage As String = Reflection.MethodInfo.GetCurrentMethod.Name
-                Throw New Exception("ErrorIn " & errMesage & " " & vbCrLf & ex.ToString)
+                Dim methodName As String = Reflection.MethodInfo.GetCurrentMethod.Name
+                Throw New Exception("ErrorIn " & methodName & " " & vbCrLf & ex.ToString)
             End Try
         End Function
 
