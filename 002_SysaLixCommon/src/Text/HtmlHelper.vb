@@ -182,7 +182,7 @@ Namespace Text
             HtmlReference) As String()
             Dim i As Int16
             Dim matches As Match
-            Dim groups As String(), groups2 As String(), groups3 As String(), groups4 As String()
+            Dim groups As String(), spanImages As String(), srcValues As String(), backgroundUrls As String()
             Try
 
                 ' Both searches below run over the same page text held by this finder.
@@ -193,13 +193,13 @@ Namespace Text
                 ' what each number holds.
                 groups = htmlFinder.GetGroupsByNumber(matches, 6)
 
-                groups3 = htmlFinder.GetGroupsByNumber(matches, 3)
+                srcValues = htmlFinder.GetGroupsByNumber(matches, 3)
 
-                groups = Helper.Strings.AddArray(groups, groups3)
+                groups = Helper.Strings.AddArray(groups, srcValues)
 
 
-                groups4 = htmlFinder.GetGroupsByNumber(matches, 1)
-                groups = Helper.Strings.AddArray(groups, groups4)
+                backgroundUrls = htmlFinder.GetGroupsByNumber(matches, 1)
+                groups = Helper.Strings.AddArray(groups, backgroundUrls)
 
                 ' A second search on the same text picks image paths written as text inside a
                 ' span. They end in files/image, then 1 to 5 word characters and a 3- or
@@ -209,8 +209,8 @@ Namespace Text
                 matches = _
                     htmlFinder.GetMatchObject("<span>(.*?files/image\w{1,5}\.\w{3,4}).*</span>", _
                                                False, SysaLix.Common.RegexExp.FindReplace.regexExpOptions.WC)
-                groups2 = htmlFinder.GetGroupsByNumber(matches, 1)
-                groups = Helper.Strings.AddArray(groups, groups2)
+                spanImages = htmlFinder.GetGroupsByNumber(matches, 1)
+                groups = Helper.Strings.AddArray(groups, spanImages)
 
                 ' Filtered values are set to "" rather than removed, so the returned array keeps
                 ' one slot per capture and callers must skip empty strings.
