@@ -203,7 +203,7 @@ Public Class Converter
     Public Shared Function TextConverter(ByVal input As String, ByVal srcCodePage As CodePage, ByVal tgtCodePage As CodePage) As String
         Dim bytesOfText As Byte()
         Dim srcEncoding As System.Text.Encoding
-        Dim tgtEncodidng As System.Text.Encoding
+        Dim tgtEncoding As System.Text.Encoding
 
         Try
             ' The input becomes bytes in the system code page, not in srcCodePage, and Convert
@@ -213,9 +213,9 @@ Public Class Converter
             bytesOfText = System.Text.Encoding.Default.GetBytes(input)
 
             srcEncoding = System.Text.Encoding.GetEncoding(srcCodePage)
-            tgtEncodidng = System.Text.Encoding.GetEncoding(tgtCodePage)
+            tgtEncoding = System.Text.Encoding.GetEncoding(tgtCodePage)
 
-            bytesOfText = System.Text.Encoding.Convert(srcEncoding, tgtEncodidng, bytesOfText)
+            bytesOfText = System.Text.Encoding.Convert(srcEncoding, tgtEncoding, bytesOfText)
 
             Return SysaLix.Common.Helper.Strings.BytesToString(bytesOfText, False)
         Catch ex As Exception
