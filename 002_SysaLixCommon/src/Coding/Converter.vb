@@ -279,7 +279,7 @@ Public Class Converter
             Case Encode.ANSI
                 ' The code page goes through MyCodePageIs first, so an unrecognised value becomes
                 ' WESTERN_EUROPEAN_WINDOWS instead of causing an error.
-                Return System.Text.Encoding.GetEncoding(Fix(MyCodePageIs(codepage)))
+                Return System.Text.Encoding.GetEncoding(MyCodePageIs(codepage))
             Case Encode.BIGENDIANUNICODE
                 Return System.Text.Encoding.BigEndianUnicode
             Case Encode.UNICODE
