@@ -4,7 +4,7 @@ Public Class Performance
     ' в ms у нас милисекунды
     Public Shared Function GetTimeDiff(ByVal timePrevious As Date, ByVal ms As Integer) As String
 
-        Dim tsTimeEllapt As TimeSpan = Nothing
+        Dim tsTimeElapsed As TimeSpan = Nothing
         ' timeNow keeps only the time of day to whole seconds. The millisecond parts are read
         ' from the same instant and compared below.
         Dim dateNow As Date = Now
@@ -12,28 +12,28 @@ Public Class Performance
         Dim msNow As Integer = dateNow.Millisecond
 
         Try
-            tsTimeEllapt = timeNow.Subtract(timePrevious)
+            tsTimeElapsed = timeNow.Subtract(timePrevious)
 
             Dim strHour As String
             Dim strMinute As String
-            Dim strSacond As Integer
+            Dim intSecond As Integer
 
-            If tsTimeEllapt.Hours = 0 Then
+            If tsTimeElapsed.Hours = 0 Then
                 strHour = ""
             Else
-                strHour = tsTimeEllapt.Hours & ":"
+                strHour = tsTimeElapsed.Hours & ":"
             End If
 
-            If tsTimeEllapt.Minutes = 0 Then
+            If tsTimeElapsed.Minutes = 0 Then
                 strMinute = ""
             Else
-                strMinute = tsTimeEllapt.Minutes & ":"
+                strMinute = tsTimeElapsed.Minutes & ":"
             End If
 
-            If tsTimeEllapt.Seconds = 0 Then
-                strSacond = 0
+            If tsTimeElapsed.Seconds = 0 Then
+                intSecond = 0
             Else
-                strSacond = tsTimeEllapt.Seconds
+                intSecond = tsTimeElapsed.Seconds
             End If
 
             Dim Millisecond As Integer
@@ -44,16 +44,16 @@ Public Class Performance
             Else
                 'конец начало
                 Millisecond = 1000 + msNow - ms
-                strSacond = strSacond - 1
+                intSecond = intSecond - 1
                 ' если секунды на нуле прошла минута и можно от минут одну отнять
-                If strSacond < 0 Then
+                If intSecond < 0 Then
                     ' Borrowing from zero seconds wraps to 59 and takes one minute, or with zero
                     ' minutes one hour, leaving 59 minutes.
-                    strSacond = 59
+                    intSecond = 59
                     If strMinute <> "" Then
-                        strMinute = (tsTimeEllapt.Minutes - 1) & ":"
+                        strMinute = (tsTimeElapsed.Minutes - 1) & ":"
                     ElseIf strHour <> "" Then
-                        strHour = (tsTimeEllapt.Hours - 1) & ":"
+                        strHour = (tsTimeElapsed.Hours - 1) & ":"
                         strMinute = "59:"
                     End If
                 End If
@@ -61,7 +61,7 @@ Public Class Performance
 
             ' Example: 1 min 5 s and 300 ms give "1:5сек. 300". Zero hours and minutes are left
             ' out, and seconds are not zero-padded.
-            GetTimeDiff = strHour & strMinute & strSacond.ToString & "сек. " & Millisecond
+            GetTimeDiff = strHour & strMinute & intSecond.ToString & "сек. " & Millisecond
 
         Catch ex As Exception
             Throw New Exception("Ошибка в Performance.GetTimeDiff (Вернуть разницу во времени между двумя датами)" & vbNewLine & _
