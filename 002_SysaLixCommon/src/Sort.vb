@@ -9,15 +9,15 @@ Public Class Sort
     ''' <returns>True, если сортировка выполнена без ошибок</returns>
     Public Shared Function SortByList(ByVal arrList() As String, ByVal list() As String, Optional ByVal separator As String = "|") As Boolean
         Try
-            Dim cHange As String
+            Dim temp As String
             Dim i As Short
             Dim j As Short
             For i = 0 To list.GetUpperBound(0)
                 For j = i To arrList.GetUpperBound(0)
                     If arrList(j).IndexOf(list(i) + separator) = 0 Then
-                        cHange = arrList(i)
+                        temp = arrList(i)
                         arrList(i) = arrList(j)
-                        arrList(j) = cHange
+                        arrList(j) = temp
                         Exit For
                     End If
                 Next
