@@ -21,18 +21,18 @@ Public Class CommandLine : Inherits System.Collections.Specialized.StringDiction
   ''' </summary>
   Public Sub New(ByVal args As String())
     Dim arg As String
-    Dim args2(30) As String
+    Dim parts(30) As String
 
-    SysaLix.Common.Helper.Strings.Split(System.Environment.CommandLine, " /", args2)
-    For count As Integer = 0 To args2.Length - 1
-      args2(count) = "/"c & args2(count)
+    SysaLix.Common.Helper.Strings.Split(System.Environment.CommandLine, " /", parts)
+    For count As Integer = 0 To parts.Length - 1
+      parts(count) = "/"c & parts(count)
     Next
 
     ' args only decides whether parsing happens. The switches themselves always come from
     ' Environment.CommandLine.
     If args Is Nothing OrElse args.Length = 0 Then Exit Sub
     Try
-      For Each arg In args2
+      For Each arg In parts
         ' Look for new parameters (-,/ or --) and a possible 
         ' value (=: and value)
         Dim m As Match = nameValueRegex.Match(arg)
